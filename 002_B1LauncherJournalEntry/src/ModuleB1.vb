@@ -1,0 +1,230 @@
+Imports System.Reflection
+Imports SAPbobsCOM
+Imports CommonLib
+
+Imports Abstract
+
+Imports CommonLib.Application
+Imports CommonLib.NotifyEventLog
+Imports CommonLib.B1Utils
+
+Module ModuleB1
+	''' <summary>
+	''' Full path of the file being imported, kept so the final handler can move it aside. It stays
+	''' empty until the first file starts, so an early failure moves nothing.
+	''' </summary>
+	Private _fileInProcess As String = ""
+
+	''' <summary>
+	''' Held at module level for the whole run. Every instance with the same assembly simple name
+	''' competes for this one named mutex.
+	''' </summary>
+	Dim mutex As System.Threading.Mutex = Nothing
+
+	Sub Main(ByVal args As String())
+		Dim m_B1Connection As SAPbobsCOM.Company = Nothing
+
+		Application._config = Nothing
+		Try
+			Call writeSystemEventLog( _
+				CommonLib.NotifyEventLog.SystemEventErrorLevel.cvInfo, 9001, _
+				String.Format("*** Start Journal Entries import process ***"))
+
+			Dim createdNew As Boolean
+			' When createdNew is False another process already owns the name, so this one exits
+			' before reading configuration or touching the database.
+			mutex = New System.Threading.Mutex(True, MELNOFEN_CShared.getAssemblySimpleName, createdNew)
+			If createdNew = False Then
+				Call writeSystemEventLog( _
+					CommonLib.NotifyEventLog.SystemEventErrorLevel.cvInfo, 6130, _
+					String.Format("'{0}' already running. This instance will be closed.", MELNOFEN_CShared.getAssemblySimpleName))
+
+				Return
+			End If
+
+
+			Dim cfgKey As String = System.Configuration.ConfigurationManager.AppSettings("config")
+			' AppSettings gives Nothing for a missing key, and in VB Nothing compares equal to "",
+			' so a missing key and an empty one both stop here.
+			If cfgKey = "" Then
+				Call writeSystemEventLog( _
+					CommonLib.NotifyEventLog.SystemEventErrorLevel.cvError, 6001, _
+					String.Format("Parameter '{0}' missing in file '{1}'.", "config", MELNOFEN_CShared.getAssemblyName & ".config"))
+
+				Return
+			End If
+			Call writeSystemEventLog( _
+				CommonLib.NotifyEventLog.SystemEventErrorLevel.cvInfo, 9002, _
+				String.Format("Configuration repository: '{0}'", cfgKey))
+
+
+			If initLogManager(cfgKey) = Nothing Then
+				Return
+			End If
+
+			Application._commonApp = _
+			  New CommonLib.Application(CommonLib.Application.InterfaceType.cvFramework, cfgKey)
+
+			'** Read configuration
+			'
+			Application._config = _
+				TryCast(Application._commonApp.factoryInstance(Instance.cvAppConfiguration), AppConfiguration)
+
+			' If the factory does not return an AppConfiguration, TryCast yields Nothing and this
+			' line throws, ending in the generic handler below.
+			Call writeSystemEventLog( _
+				CommonLib.NotifyEventLog.SystemEventErrorLevel.cvInfo, 9004, _
+				String.Format("Required connection to company '{0}' for '{1}' environment.", Application._config.companyDB, Application._config.cmpEnvironment))
+
+			m_B1Connection = _
+				TryCast(Application._commonApp.factoryInstance(Instance.cvCompany), Company)
+
+
+		Catch ex1 As CommonLib.TracePluginInitException
+			' Trace logging could not be started, so the failure is reported only to the system
+			' event log.
+			Call writeSystemEventLog( _
+				CommonLib.NotifyEventLog.SystemEventErrorLevel.cvError, 6004, _
+				String.Format("Error loading trace plugin '{0}' with configuration key '{1}': '{2}'", _
+				MAppPlugIns.plugIns.Keys.ElementAtOrDefault(0), _
+				System.Configuration.ConfigurationManager.AppSettings("config"), _
+				ex1.Message))
+
+			Return
+		Catch ex As Exception
+			Call writeSystemEventLog( _
+				CommonLib.NotifyEventLog.SystemEventErrorLevel.cvError, _
+				5004, _
+				String.Format("{0}", ex.Message))
+
+			Return
+
+		End Try
+
+
+		' A failed environment check only logs a warning and stops before any file is read.
+		Try
+			Call writeTrace( _
+				Abstract.LogManager.ILogTrace.TraceLevels.cvInfo, _
+				String.Format("### Starting new import..."))
+
+			Dim tipoEnvironment As CommonLib.B1Admin.TipiEnvironment
+			tipoEnvironment = New CommonLib.B1Admin(m_B1Connection).checkEnvironment(Application._config.cmpEnvironment)
+
+			Call writeTrace( _
+				Abstract.LogManager.ILogTrace.TraceLevels.cvInfo, _
+					String.Format("Import running db '{0}' on '{1}' environment.", _
+								Application._config.companyDB, tipoEnvironment))
+
+		Catch ex As Exception
+			' Line feeds are removed so the message stays on one trace line.
+			Call writeTrace( _
+				Abstract.LogManager.ILogTrace.TraceLevels.cvWarning, _
+				ex.Message.Replace(vbLf, ""))
+
+			Return
+		End Try
+
+		'** Ciclo di import del singolo database
+		Try
+			Call writeTrace(Abstract.LogManager.ILogTrace.TraceLevels.cvInfo, _
+				String.Format("*** Start Journal Entries import process ***"))
+
+			Dim localPrimaNota As LauncherPrimaNota = New LauncherPrimaNota(Application._config, m_B1Connection)
+
+			importPrimaNota(localPrimaNota, Application._config)
+
+
+		Catch ex As Exception
+			' The file loop runs inside this Try, so the first exception stops the remaining
+			' files. Only the file then in process is moved to the failed folder.
+			Call writeTraceActivity( _
+				Abstract.LogManager.ILogTrace.TraceLevels.cvError, _
+				ex.Message)
+
+			Dim fileXXX As String = ""
+			Call MELNOFEN_CShared.splitFileName(_fileInProcess, filename:=fileXXX)
+
+			If fileXXX.Equals("") Then
+				Return
+			End If
+
+			Dim failedFile As String = Application._commonApp.moveFileInFailed(_fileInProcess)
+
+			' An empty result means the file was not moved, which is logged as archiving
+			' deactivated.
+			If Not failedFile.Equals("") Then
+				Call writeTrace(Abstract.LogManager.ILogTrace.TraceLevels.cvWarning, _
+				String.Format("File failed archived in '{0}'.", failedFile))
+			Else
+				Call writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.cvWarning, _
+						  String.Format("File failed not archived because deactivated."))
+			End If
+		End Try
+
+	End Sub
+
+	Private Sub importPrimaNota(lnc As LauncherPrimaNota, config As AppConfiguration)
+		' Plain concatenation: importAbsolutePath must end with a separator, and so must
+		' importWorkPath, since bare file names are appended to it.
+		Dim pathImport As String = config.importAbsolutePath & config.importWorkPath
+		Dim filesToImport As ArrayList = getFilesToImport(pathImport, config.maskFileCoGe)
+
+		If filesToImport.Count = 0 Then
+			Call writeTraceActivity( _
+				Abstract.LogManager.ILogTrace.TraceLevels.cvInfo, _
+				String.Format("No file Journal Entry ({0}) is present into work directory.", config.maskFileCoGe))
+
+			Return
+		End If
+
+		Call writeTraceActivity( _
+			Abstract.LogManager.ILogTrace.TraceLevels.cvInfo, _
+			String.Format("'{0}' Journal Entry files are present in '{1}'", filesToImport.Count, pathImport))
+
+		For Each fileToImport As String In filesToImport
+			' Set before run so that, if run throws, the outer handler knows which file to move
+			' aside.
+			_fileInProcess = pathImport + fileToImport
+
+			Call writeTrace( _
+				Abstract.LogManager.ILogTrace.TraceLevels.cvInfo, _
+				String.Format("Importing file '{0}'.", pathImport & fileToImport))
+
+			' A False result leaves the file in the work folder, neither archived nor moved aside,
+			' and the loop goes on with the next file.
+			If lnc.run(pathImport & fileToImport, CommonLib.com.garnolio.b1.IImport.DocToImport.cvJournalEntry) Then
+				Dim fileArchived As String = Application._commonApp.moveFileInArchive(pathImport & fileToImport)
+
+				Call writeTraceActivity( _
+					Abstract.LogManager.ILogTrace.TraceLevels.cvInfo, _
+					String.Format("File archived in '{0}'.", fileArchived))
+			End If
+		Next
+	End Sub
+
+	Private Function getFilesToImport(ByVal path As String, mask As String) As ArrayList
+		Dim fp As String
+
+		Dim filesFullPath() As String = System.IO.Directory.GetFileSystemEntries(path, mask)
+
+		Dim filesToImport As ArrayList = New ArrayList
+
+		For Each fp In filesFullPath
+			Dim dmy As String = ""
+			Dim ext As String = ""
+			Dim filename As String
+			Dim drv As String = ""
+			Dim efd As String = ""
+			Call MELNOFEN_CShared.splitFileName(fp, drive:=drv, path:=efd, filename:=dmy, extention:=ext)
+			' Only the name and extension are kept, so "C:\in\je01.csv" becomes "je01.csv". The
+			' caller prefixes the work folder again.
+			filename = dmy & "." & ext
+
+			filesToImport.Add(filename)
+		Next
+
+		Return filesToImport
+	End Function
+
+End Module
