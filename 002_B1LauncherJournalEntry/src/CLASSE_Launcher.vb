@@ -48,7 +48,7 @@ Public Class LauncherPrimaNota
 	
 	Public Function run(filenameToImport As String) As Boolean Implements com.garnolio.b1.IImport.run
 		
-		Throw New NotImplementedException
+		Return run(filenameToImport, com.garnolio.b1.IImport.DocToImport.JournalEntry)
 		
        End Function
 	
@@ -251,7 +251,7 @@ Public Class LauncherPrimaNota
 			' kept.
 			If Me._cmp.InTransaction Then
 				Me._cmp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
-				writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.ALERT, String.Format(">>> Rollbacked transaction"))
+				writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.critical, String.Format(">>> Rollbacked transaction"))
 			End If
 			Throw New B1ApplicationException(Ex.Message)
 			
@@ -628,7 +628,7 @@ Public Class LauncherPrimaNota
 			retVal = ""
 		Else
 			retVal = bp.DebitorAccount
-			System.Runtime.InteropServices.Marshal.ReleaseComObject(bp)
+			If System.Runtime.InteropServices.Marshal.IsComObject(bp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(bp)
 		End If
 		Return retVal
        End Function

@@ -1,7 +1,7 @@
 Imports B1LauncherJournalEntry.Application
 Imports CommonLib
-Imports N4NLogService
-Imports N4NLogService.LogManager
+Imports GARNOLIOLogService
+Imports GARNOLIOLogService.LogManager
 
 Module MAppPlugIns
     Public plugIns As Dictionary(Of String, PlugIn)
@@ -104,13 +104,13 @@ Module MAppPlugIns
     Public Sub writeTraceActivity(level As Abstract.LogManager.ILogTrace.TraceLevels, message As String)
         Dim proceed As Boolean = False
 
-        If (level = Abstract.LogManager.ILogTrace.TraceLevels.information) Then
+        If (level = Abstract.LogManager.ILogTrace.TraceLevels.info) Then
             proceed = True
         ElseIf (level = Abstract.LogManager.ILogTrace.TraceLevels.success And
                 _config.traceSuccess) Then
             proceed = True
         ElseIf ((level = Abstract.LogManager.ILogTrace.TraceLevels.warning _
-                Or level = Abstract.LogManager.ILogTrace.TraceLevels.failure) And
+                Or level = Abstract.LogManager.ILogTrace.TraceLevels.critical) And
                 _config.traceFail) Then
             proceed = True
         End If

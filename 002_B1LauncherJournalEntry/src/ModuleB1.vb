@@ -27,7 +27,7 @@ Module ModuleB1
 		Application._config = Nothing
 		Try
 			Call writeSystemEventLog( _
-				CommonLib.NotifyEventLog.SystemEventErrorLevel.cvInfo, 9001, _
+				CommonLib.NotifyEventLog.SystemEventErrorLevel.information, 9001, _
 				String.Format("*** Start Journal Entries import process ***"))
 
 			Dim createdNew As Boolean
@@ -36,7 +36,7 @@ Module ModuleB1
 			mutex = New System.Threading.Mutex(True, MELNOFEN_CShared.getAssemblySimpleName, createdNew)
 			If createdNew = False Then
 				Call writeSystemEventLog( _
-					CommonLib.NotifyEventLog.SystemEventErrorLevel.cvInfo, 6130, _
+					CommonLib.NotifyEventLog.SystemEventErrorLevel.information, 6130, _
 					String.Format("'{0}' already running. This instance will be closed.", MELNOFEN_CShared.getAssemblySimpleName))
 
 				Return
@@ -48,13 +48,13 @@ Module ModuleB1
 			' so a missing key and an empty one both stop here.
 			If cfgKey = "" Then
 				Call writeSystemEventLog( _
-					CommonLib.NotifyEventLog.SystemEventErrorLevel.cvError, 6001, _
+					CommonLib.NotifyEventLog.SystemEventErrorLevel.failure, 6001, _
 					String.Format("Parameter '{0}' missing in file '{1}'.", "config", MELNOFEN_CShared.getAssemblyName & ".config"))
 
 				Return
 			End If
 			Call writeSystemEventLog( _
-				CommonLib.NotifyEventLog.SystemEventErrorLevel.cvInfo, 9002, _
+				CommonLib.NotifyEventLog.SystemEventErrorLevel.information, 9002, _
 				String.Format("Configuration repository: '{0}'", cfgKey))
 
 
@@ -63,28 +63,28 @@ Module ModuleB1
 			End If
 
 			Application._commonApp = _
-			  New CommonLib.Application(CommonLib.Application.InterfaceType.cvFramework, cfgKey)
+			  New CommonLib.Application(CommonLib.Application.InterfaceType.Contabilita, cfgKey)
 
 			'** Read configuration
 			'
 			Application._config = _
-				TryCast(Application._commonApp.factoryInstance(Instance.cvAppConfiguration), AppConfiguration)
+				TryCast(Application._commonApp.factoryInstance(Instance.AppConfiguration), AppConfiguration)
 
 			' If the factory does not return an AppConfiguration, TryCast yields Nothing and this
 			' line throws, ending in the generic handler below.
 			Call writeSystemEventLog( _
-				CommonLib.NotifyEventLog.SystemEventErrorLevel.cvInfo, 9004, _
+				CommonLib.NotifyEventLog.SystemEventErrorLevel.information, 9004, _
 				String.Format("Required connection to company '{0}' for '{1}' environment.", Application._config.companyDB, Application._config.cmpEnvironment))
 
 			m_B1Connection = _
-				TryCast(Application._commonApp.factoryInstance(Instance.cvCompany), Company)
+				TryCast(Application._commonApp.factoryInstance(Instance.B1Connection), Company)
 
 
 		Catch ex1 As CommonLib.TracePluginInitException
 			' Trace logging could not be started, so the failure is reported only to the system
 			' event log.
 			Call writeSystemEventLog( _
-				CommonLib.NotifyEventLog.SystemEventErrorLevel.cvError, 6004, _
+				CommonLib.NotifyEventLog.SystemEventErrorLevel.failure, 6004, _
 				String.Format("Error loading trace plugin '{0}' with configuration key '{1}': '{2}'", _
 				MAppPlugIns.plugIns.Keys.ElementAtOrDefault(0), _
 				System.Configuration.ConfigurationManager.AppSettings("config"), _
@@ -93,7 +93,7 @@ Module ModuleB1
 			Return
 		Catch ex As Exception
 			Call writeSystemEventLog( _
-				CommonLib.NotifyEventLog.SystemEventErrorLevel.cvError, _
+				CommonLib.NotifyEventLog.SystemEventErrorLevel.failure, _
 				5004, _
 				String.Format("{0}", ex.Message))
 
@@ -105,21 +105,21 @@ Module ModuleB1
 		' A failed environment check only logs a warning and stops before any file is read.
 		Try
 			Call writeTrace( _
-				Abstract.LogManager.ILogTrace.TraceLevels.cvInfo, _
+				Abstract.LogManager.ILogTrace.TraceLevels.info, _
 				String.Format("### Starting new import..."))
 
 			Dim tipoEnvironment As CommonLib.B1Admin.TipiEnvironment
 			tipoEnvironment = New CommonLib.B1Admin(m_B1Connection).checkEnvironment(Application._config.cmpEnvironment)
 
 			Call writeTrace( _
-				Abstract.LogManager.ILogTrace.TraceLevels.cvInfo, _
+				Abstract.LogManager.ILogTrace.TraceLevels.info, _
 					String.Format("Import running db '{0}' on '{1}' environment.", _
 								Application._config.companyDB, tipoEnvironment))
 
 		Catch ex As Exception
 			' Line feeds are removed so the message stays on one trace line.
 			Call writeTrace( _
-				Abstract.LogManager.ILogTrace.TraceLevels.cvWarning, _
+				Abstract.LogManager.ILogTrace.TraceLevels.warning, _
 				ex.Message.Replace(vbLf, ""))
 
 			Return
@@ -127,7 +127,7 @@ Module ModuleB1
 
 		'** Ciclo di import del singolo database
 		Try
-			Call writeTrace(Abstract.LogManager.ILogTrace.TraceLevels.cvInfo, _
+			Call writeTrace(Abstract.LogManager.ILogTrace.TraceLevels.info, _
 				String.Format("*** Start Journal Entries import process ***"))
 
 			Dim localPrimaNota As LauncherPrimaNota = New LauncherPrimaNota(Application._config, m_B1Connection)
@@ -139,7 +139,7 @@ Module ModuleB1
 			' The file loop runs inside this Try, so the first exception stops the remaining
 			' files. Only the file then in process is moved to the failed folder.
 			Call writeTraceActivity( _
-				Abstract.LogManager.ILogTrace.TraceLevels.cvError, _
+				Abstract.LogManager.ILogTrace.TraceLevels.critical, _
 				ex.Message)
 
 			Dim fileXXX As String = ""
@@ -154,10 +154,10 @@ Module ModuleB1
 			' An empty result means the file was not moved, which is logged as archiving
 			' deactivated.
 			If Not failedFile.Equals("") Then
-				Call writeTrace(Abstract.LogManager.ILogTrace.TraceLevels.cvWarning, _
+				Call writeTrace(Abstract.LogManager.ILogTrace.TraceLevels.warning, _
 				String.Format("File failed archived in '{0}'.", failedFile))
 			Else
-				Call writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.cvWarning, _
+				Call writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.warning, _
 						  String.Format("File failed not archived because deactivated."))
 			End If
 		End Try
@@ -172,14 +172,14 @@ Module ModuleB1
 
 		If filesToImport.Count = 0 Then
 			Call writeTraceActivity( _
-				Abstract.LogManager.ILogTrace.TraceLevels.cvInfo, _
+				Abstract.LogManager.ILogTrace.TraceLevels.info, _
 				String.Format("No file Journal Entry ({0}) is present into work directory.", config.maskFileCoGe))
 
 			Return
 		End If
 
 		Call writeTraceActivity( _
-			Abstract.LogManager.ILogTrace.TraceLevels.cvInfo, _
+			Abstract.LogManager.ILogTrace.TraceLevels.info, _
 			String.Format("'{0}' Journal Entry files are present in '{1}'", filesToImport.Count, pathImport))
 
 		For Each fileToImport As String In filesToImport
@@ -188,16 +188,16 @@ Module ModuleB1
 			_fileInProcess = pathImport + fileToImport
 
 			Call writeTrace( _
-				Abstract.LogManager.ILogTrace.TraceLevels.cvInfo, _
+				Abstract.LogManager.ILogTrace.TraceLevels.info, _
 				String.Format("Importing file '{0}'.", pathImport & fileToImport))
 
 			' A False result leaves the file in the work folder, neither archived nor moved aside,
 			' and the loop goes on with the next file.
-			If lnc.run(pathImport & fileToImport, CommonLib.com.garnolio.b1.IImport.DocToImport.cvJournalEntry) Then
+			If lnc.run(pathImport & fileToImport, CommonLib.com.garnolio.b1.IImport.DocToImport.JournalEntry) Then
 				Dim fileArchived As String = Application._commonApp.moveFileInArchive(pathImport & fileToImport)
 
 				Call writeTraceActivity( _
-					Abstract.LogManager.ILogTrace.TraceLevels.cvInfo, _
+					Abstract.LogManager.ILogTrace.TraceLevels.info, _
 					String.Format("File archived in '{0}'.", fileArchived))
 			End If
 		Next

@@ -39,7 +39,7 @@ Public Class Registrazione
 		Dim importoBal As Single = 0
 
 		For Each opr As Operazione In operazioni.Values
-			If opr.dareAvere = Operazione.DareAvere.Dare Then
+			If opr.dareAvere = Documento.TipoRegistrazione.Dare Then
 				importoBal -= opr.importo
 			Else
 				importoBal += opr.importo
@@ -124,5 +124,11 @@ Public Class JournalEntryRegistrationUnbalanceException : Inherits ApplicationEx
 			row, _
 			numReg, _
 			diff))
+	End Sub
+End Class
+
+Public Class DataValidationException : Inherits ApplicationException
+	Sub New(ByVal message As String)
+		MyBase.New(message)
 	End Sub
 End Class

@@ -135,7 +135,7 @@ Public Class B1Admin
         lRetCode = tblMd.Add()
 
         If lRetCode <> 0 Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(tblMd)
+            If System.Runtime.InteropServices.Marshal.IsComObject(tblMd) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(tblMd)
             _cmp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
             _cmp.GetLastError(lErr, sErr)
 
@@ -144,10 +144,10 @@ Public Class B1Admin
         Else
             ' The table metadata object is released before addField creates a field metadata
             ' object.
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(tblMd)
+            If System.Runtime.InteropServices.Marshal.IsComObject(tblMd) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(tblMd)
 
             If Not addField(FLD_ENVIR, FLD_ENVIR_DESC, FLD_ENVIR_SIZE, lErr, sErr) Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(tblMd)
+                If System.Runtime.InteropServices.Marshal.IsComObject(tblMd) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(tblMd)
                 _cmp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
                 _cmp.GetLastError(lErr, sErr)
 
@@ -189,13 +189,13 @@ Public Class B1Admin
         lRetCode = fldMd.Add()
 
         If lRetCode <> 0 Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(fldMd)
+            If System.Runtime.InteropServices.Marshal.IsComObject(fldMd) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(fldMd)
 
             _cmp.GetLastError(lErr, sErr)
 
             Return False
         Else
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(fldMd)
+            If System.Runtime.InteropServices.Marshal.IsComObject(fldMd) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(fldMd)
             fldMd = Nothing
             Return True
         End If

@@ -112,7 +112,7 @@ Module MApplication
         ' In primo luogo costruiamo l'agente di gestione dei messaggi
         ' ------------------------------------------------------------------------------------
         Try
-            messageAgent = New Abstract.NotifyEventLog(MELNOFEN_CShared.getAssemblySimpleName, _
+            messageAgent = New NotifyEventLog(MELNOFEN_CShared.getAssemblySimpleName, _
                                                        MELNOFEN_CShared.getAssemblyName)
         Catch exSec As Security.SecurityException
             ' A SecurityException is rethrown with only its message and is not logged as a free

@@ -8,7 +8,7 @@ Imports TalmeDor.CShared
 ''' once it reaches the size limit.
 ''' </summary>
 Public Class Trace
-    Inherits GARNOLIOLogService.LogManager.LogTrace.IAccessory
+    Implements GARNOLIOLogService.LogManager.LogTrace.IAccessory
     Implements GARNOLIOLogService.LogManager.LogTrace.ILogTrace
 
     Private _container As String = ""

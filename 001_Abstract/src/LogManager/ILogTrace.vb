@@ -13,6 +13,7 @@ Public Interface ILogTrace
         info = 1
         warning = 2
         critical = 3
+        success = 4
     End Enum
 End Interface
 End Namespace

@@ -34,6 +34,7 @@ Public Class OError
             .Code = lastError.Code
             .Message = lastError.Message
             .Source = lastError.Source
+            .Category = lastError.Category
             .CodeButtons = lastError.CodeButtons
             .IdHelp = lastError.IdHelp
             .Level = lastError.Level
