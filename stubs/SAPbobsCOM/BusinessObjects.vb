@@ -109,19 +109,31 @@ Public Class Recordset
         _cmp = cmp
     End Sub
 
+    ''' <summary>
+    ''' A NULL, or any field of an empty result, holds the empty value of its column's type: "" or 0.
+    ''' </summary>
     Public Sub DoQuery(ByVal queryStr As String)
-        Fields.row = _cmp.firstRow(queryStr)
+        Using rdr As Mono.Data.Sqlite.SqliteDataReader = _cmp.command(queryStr).ExecuteReader()
+            Dim found As Boolean = rdr.Read()
+            ReDim Fields.row(rdr.FieldCount - 1)
+            For i As Integer = 0 To rdr.FieldCount - 1
+                If found AndAlso Not rdr.IsDBNull(i) Then
+                    Fields.row(i) = rdr.GetValue(i)
+                ElseIf rdr.GetFieldType(i) Is GetType(String) Then
+                    Fields.row(i) = ""
+                Else
+                    Fields.row(i) = Activator.CreateInstance(rdr.GetFieldType(i))
+                End If
+            Next
+        End Using
     End Sub
 End Class
 
 Public Class Fields
     Friend row() As Object
 
-    ''' <summary>
-    ''' On an empty result every field's Value is Nothing.
-    ''' </summary>
     Public Function Item(ByVal index As Integer) As Field
-        Return New Field With {.Value = If(row Is Nothing, Nothing, row(index))}
+        Return New Field With {.Value = row(index)}
     End Function
 End Class
 
