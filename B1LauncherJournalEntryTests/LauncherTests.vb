@@ -149,7 +149,7 @@ Public Class LauncherTests
     End Sub
 
     <Fact>
-    Public Sub BalancesArePostedOnTheCounterpartyAccount()
+    Public Sub ImporterPostsBalancesOnTheCounterpartyAccountAndJournalEntriesByDefault()
         Dim folder As String = launcher()
         Dim companies As String = Path.Combine(folder, "companies")
         company(companies, "DEV")
@@ -184,6 +184,11 @@ Public Class LauncherTests
             Assert.False(lnc.run("data/work/SALDI2.csv", DocToImport.Balance))
             Assert.Contains("<WARN> - /[Row 2] For the SIV Account 11/03/ the corresponding B1 code is missing on importing record./", traceOf(folder))
             Assert.Equal(3L, posted(folder))
+
+            ' The one-argument run imports journal entries.
+            importFile(folder, "PN001.csv", HEADER_JE, "2026-12-01;R1;V;;1001;10.00;D;1;P", "2026-12-01;R1;V;;4001;10.00;A;1;P")
+            Assert.True(lnc.run("data/work/PN001.csv"))
+            Assert.Equal(4L, posted(folder))
         Finally
             Environment.CurrentDirectory = startFolder
         End Try
