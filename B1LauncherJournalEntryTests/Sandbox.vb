@@ -4,6 +4,11 @@
 Friend Module Sandbox
     Friend ReadOnly binDir As String = Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location)
 
+    ''' <summary>
+    ''' The folders of the sample repository, which the launcher's build makes beside the program.
+    ''' </summary>
+    Private ReadOnly SAMPLE_FOLDERS() As String = {"companies", "data/work", "data/archive", "data/failed", "log/store"}
+
     Friend Const HEADER_JE As String = "DATA;NUMERO;DESCRIZIONE1;DESCRIZIONE2;CONTO;IMPORTO;DA;SEZIONALE;TIPO"
 
     Function newFolder() As String
@@ -24,7 +29,7 @@ Friend Module Sandbox
             Directory.CreateDirectory(Path.GetDirectoryName(target))
             File.Copy(f, target)
         Next
-        For Each d As String In {"companies", "data/work", "data/archive", "data/failed", "log/store"}
+        For Each d As String In SAMPLE_FOLDERS
             Directory.CreateDirectory(Path.Combine(folder, d))
         Next
         Return folder
@@ -37,7 +42,7 @@ Friend Module Sandbox
     Function repository(folder As String, ParamArray changes() As String) As String
         Dim doc As New XmlDocument
         doc.Load(Path.Combine(binDir, "Repository.xml"))
-        For Each d As String In {"companies", "data/work", "data/archive", "data/failed", "log/store"}
+        For Each d As String In SAMPLE_FOLDERS
             Directory.CreateDirectory(Path.Combine(folder, d))
         Next
         Dim absolute() As String = {"importAbsolutePath=" & folder & "/data/", "dbServer=" & folder & "/companies",
