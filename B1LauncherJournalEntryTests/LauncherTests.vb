@@ -1,5 +1,4 @@
 Imports B1LauncherJournalEntry
-Imports DocToImport = CommonLib.com.garnolio.b1.IImport.DocToImport
 
 Public Class LauncherTests
 
@@ -149,10 +148,43 @@ Public Class LauncherTests
     End Sub
 
     <Fact>
-    Public Sub ImporterPostsBalancesOnTheCounterpartyAccountAndJournalEntriesByDefault()
+    Public Sub BalanceStartPostsOneEntryPerTypeAndMonthOnTheCounterpartyAccount()
         Dim folder As String = launcher()
         Dim companies As String = Path.Combine(folder, "companies")
         company(companies, "DEV")
+        Const HEADER As String = "ANNO;MESE;MESESIV;CCSIV;CONTOSIV;DESCSIV;CONTOSAP;DESCSAP;CG;TIPO;SALDO;DA"
+        importFile(folder, "PN_SALDI.csv", HEADER,
+                   "2026;11;11;01;C0001;Rossi;;Rossi SpA;X;C;100.00;dare",
+                   "2026;11;11;01;C0002;Bianchi;;Bianchi Srl;X;C;40.00;avere",
+                   "2026;11;11;02;F0001;Verdi;;Verdi Srl;X;F;70.00;Avere",
+                   "2026;11;11;03;;;1001;Cassa;X;P;50.00;dare",
+                   "2026;11;11;03;;;1002;Banca;X;P;20.00;dare")
+        importFile(folder, "PN_SALDI2.csv", HEADER, "2026;11;11;03;;;;Cassa;X;P;50.00;dare")
+
+        Dim text As String = runLauncher(folder, "Saldi")
+        Assert.Contains("InstanceID: 5004" & vbLf, text)
+        Assert.Contains("'Saldi'", text)
+        Assert.Equal(0L, posted(folder))
+
+        runLauncher(folder, "balance")
+
+        Assert.Equal("3 1 Rossi SpA|3 2 Verdi Srl|3 3 Cassa", sql(companies, "SELECT GROUP_CONCAT(Series || ' ' || Number || ' ' || Memo, '|') FROM OJDT"))
+        Assert.Equal("1 0 60|2 70 0|3 0 70", sql(companies, "SELECT GROUP_CONCAT(TransId || ' ' || CAST(Debit AS INTEGER) || ' ' || CAST(Credit AS INTEGER), '|') FROM JDT1 WHERE Account = '9999'"))
+        Assert.Equal("1301 C0001|1301 C0002|2201 F0001|1001 1001|1002 1002",
+                     sql(companies, "SELECT GROUP_CONCAT(Account || ' ' || ShortName, '|') FROM JDT1 WHERE Account <> '9999'"))
+        Dim trace As String = traceOf(folder)
+        Assert.Contains("Successfully registered 'Customer' type balance operations with B1 protocol '1' for '2' entries for a total value balanced of '60' euro in 'Avere'.", trace)
+        Assert.Contains("Successfully registered 'Supplier' type balance operations with B1 protocol '2' for '1' entries for a total value balanced of '70' euro in 'Dare'.", trace)
+        Assert.Contains("Summary for registered document: '5' entries. Dare='170' euro / Avere='110' euro", trace)
+        Assert.Contains("<WARN> - /[Row 2] For the SIV Account 11/03/ the corresponding B1 code is missing on importing record./", trace)
+        Assert.Equal({"PN_SALDI2.csv"}, filesIn(folder, "work"))
+        Assert.EndsWith("_PN_SALDI.csv", Assert.Single(filesIn(folder, "archive")))
+    End Sub
+
+    <Fact>
+    Public Sub OneArgumentRunImportsJournalEntries()
+        Dim folder As String = launcher()
+        company(Path.Combine(folder, "companies"), "DEV")
         Dim startFolder As String = Environment.CurrentDirectory
         Environment.CurrentDirectory = folder
         Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", "local:" & Path.Combine(folder, "events"))
@@ -162,33 +194,9 @@ Public Class LauncherTests
             B1LauncherJournalEntry.Application._config = CType(app.factoryInstance(CommonLib.Application.Instance.AppConfiguration), CommonLib.AppConfiguration)
             Dim lnc As New LauncherPrimaNota(B1LauncherJournalEntry.Application._config,
                                              CType(app.factoryInstance(CommonLib.Application.Instance.B1Connection), SAPbobsCOM.Company))
-            Const HEADER As String = "ANNO;MESE;MESESIV;CCSIV;CONTOSIV;DESCSIV;CONTOSAP;DESCSAP;CG;TIPO;SALDO;DA"
-            importFile(folder, "SALDI.csv", HEADER,
-                       "2026;11;11;01;C0001;Rossi;;Rossi SpA;X;C;100.00;dare",
-                       "2026;11;11;01;C0002;Bianchi;;Bianchi Srl;X;C;40.00;avere",
-                       "2026;11;11;02;F0001;Verdi;;Verdi Srl;X;F;70.00;Avere",
-                       "2026;11;11;03;;;1001;Cassa;X;P;50.00;dare",
-                       "2026;11;11;03;;;1002;Banca;X;P;20.00;dare")
-
-            Assert.True(lnc.run("data/work/SALDI.csv", DocToImport.Balance))
-
-            Assert.Equal("3 1 Rossi SpA|3 2 Verdi Srl|3 3 Cassa", sql(companies, "SELECT GROUP_CONCAT(Series || ' ' || Number || ' ' || Memo, '|') FROM OJDT"))
-            Assert.Equal("1 0 60|2 70 0|3 0 70", sql(companies, "SELECT GROUP_CONCAT(TransId || ' ' || CAST(Debit AS INTEGER) || ' ' || CAST(Credit AS INTEGER), '|') FROM JDT1 WHERE Account = '9999'"))
-            Assert.Equal(3L, sql(companies, "SELECT COUNT(*) FROM JDT1 WHERE ShortName IN ('C0001', 'C0002', 'F0001') AND Account IN ('1301', '2201')"))
-            Dim trace As String = traceOf(folder)
-            Assert.Contains("Successfully registered 'Customer' type balance operations with B1 protocol '1' for '2' entries for a total value balanced of '60' euro in 'Avere'.", trace)
-            Assert.Contains("Successfully registered 'Supplier' type balance operations with B1 protocol '2' for '1' entries for a total value balanced of '70' euro in 'Dare'.", trace)
-            Assert.Contains("Summary for registered document: '5' entries. Dare='170' euro / Avere='110' euro", trace)
-
-            importFile(folder, "SALDI2.csv", HEADER, "2026;11;11;03;;;;Cassa;X;P;50.00;dare")
-            Assert.False(lnc.run("data/work/SALDI2.csv", DocToImport.Balance))
-            Assert.Contains("<WARN> - /[Row 2] For the SIV Account 11/03/ the corresponding B1 code is missing on importing record./", traceOf(folder))
-            Assert.Equal(3L, posted(folder))
-
-            ' The one-argument run imports journal entries.
             importFile(folder, "PN001.csv", HEADER_JE, "2026-12-01;R1;V;;1001;10.00;D;1;P", "2026-12-01;R1;V;;4001;10.00;A;1;P")
             Assert.True(lnc.run("data/work/PN001.csv"))
-            Assert.Equal(4L, posted(folder))
+            Assert.Equal(1L, posted(folder))
         Finally
             Environment.CurrentDirectory = startFolder
         End Try

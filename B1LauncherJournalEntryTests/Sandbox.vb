@@ -94,8 +94,8 @@ Friend Module Sandbox
     ''' <summary>
     ''' Runs the launcher copy in folder as its README says, and gives the event log it wrote.
     ''' </summary>
-    Function runLauncher(folder As String) As String
-        Dim psi As New ProcessStartInfo("mono", "B1LauncherJournalEntry.exe") With {.WorkingDirectory = folder, .UseShellExecute = False}
+    Function runLauncher(folder As String, ParamArray args() As String) As String
+        Dim psi As New ProcessStartInfo("mono", String.Join(" ", {"B1LauncherJournalEntry.exe"}.Concat(args))) With {.WorkingDirectory = folder, .UseShellExecute = False}
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
         psi.EnvironmentVariables("MONO_EVENTLOG_TYPE") = "local:" & Path.Combine(folder, "events")
         Using p As Process = Process.Start(psi)

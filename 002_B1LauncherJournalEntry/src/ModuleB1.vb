@@ -23,6 +23,8 @@ Module ModuleB1
 
 	Sub Main(ByVal args As String())
 		Dim m_B1Connection As SAPbobsCOM.Company = Nothing
+		' The first argument, when given, names the kind of document to import (Balance, JournalEntry).
+		Dim source As CommonLib.com.garnolio.b1.IImport.DocToImport = CommonLib.com.garnolio.b1.IImport.DocToImport.JournalEntry
 
 		Application._config = Nothing
 		Try
@@ -42,6 +44,9 @@ Module ModuleB1
 				Return
 			End If
 
+			If args.Length > 0 Then
+				source = [Enum].Parse(GetType(CommonLib.com.garnolio.b1.IImport.DocToImport), args(0), True)
+			End If
 
 			Dim cfgKey As String = System.Configuration.ConfigurationManager.AppSettings("config")
 			' AppSettings gives Nothing for a missing key, and in VB Nothing compares equal to "",
@@ -132,7 +137,7 @@ Module ModuleB1
 
 			Dim localPrimaNota As LauncherPrimaNota = New LauncherPrimaNota(Application._config, m_B1Connection)
 
-			importPrimaNota(localPrimaNota, Application._config)
+			importPrimaNota(localPrimaNota, Application._config, source)
 
 
 		Catch ex As Exception
@@ -164,7 +169,7 @@ Module ModuleB1
 
 	End Sub
 
-	Private Sub importPrimaNota(lnc As LauncherPrimaNota, config As AppConfiguration)
+	Private Sub importPrimaNota(lnc As LauncherPrimaNota, config As AppConfiguration, source As CommonLib.com.garnolio.b1.IImport.DocToImport)
 		' Plain concatenation: importAbsolutePath must end with a separator, and so must
 		' importWorkPath, since bare file names are appended to it.
 		Dim pathImport As String = config.importAbsolutePath & config.importWorkPath
@@ -193,7 +198,7 @@ Module ModuleB1
 
 			' A False result leaves the file in the work folder, neither archived nor moved aside,
 			' and the loop goes on with the next file.
-			If lnc.run(pathImport & fileToImport, CommonLib.com.garnolio.b1.IImport.DocToImport.JournalEntry) Then
+			If lnc.run(pathImport & fileToImport, source) Then
 				Dim fileArchived As String = Application._commonApp.moveFileInArchive(pathImport & fileToImport)
 
 				Call writeTraceActivity( _
