@@ -24,6 +24,8 @@ Public Class AbstractTests
         Assert.Equal("my.app.EXE.Config", env.configFileName)
         Assert.True(env.configIsDotNETStandard)
         Assert.False(New SharedEnvironment("bob", "/etc/app.config").configIsDotNETStandard)
+        Assert.True(New SharedEnvironment("bob", "/etc/app.exe.config").configIsDotNETStandard)
+        Assert.False(New SharedEnvironment("bob").configIsDotNETStandard)
         Assert.Throws(Of Abstract.ConfigFileMissingException)(Function() New SharedEnvironment("bob", "  "))
     End Sub
 
@@ -39,6 +41,25 @@ Public Class AbstractTests
                       first.CodeButtons.ToString(), first.Level.ToString(), first.IdHelp.ToString(), first.AlterMessage})
         Dim second As ILastError = oe.LastError()
         Assert.Equal({"0", "", "0", "0"}, {second.Code.ToString(), second.Message, second.Category.ToString(), second.Level.ToString()})
+    End Sub
+
+    <Fact>
+    Public Sub CSharedTextDatesAndFiles()
+        Assert.Equal("Mail a@b.it to x", Abstract.CShared.InsertString("Mail @ to @", {"a@b.it", "x"}))
+        Assert.Equal("b", Abstract.CShared.InsertString("@@", {"", "b"}))
+
+        Dim drive As String = "", folder As String = "", name As String = "", ext As String = ""
+        Abstract.CShared.splitFileName("/etc/my.app/config", drive, folder, name, ext)
+        Assert.Equal({"", "/etc/my.app/", "config", ""}, {drive, folder, name, ext})
+
+        ' Local time at the offset, given back in GMT.
+        Assert.Equal(New Date(2026, 12, 15, 11, 30, 0), Abstract.CShared.getDateTimeFromGMTTimeString("Tue, 15 Dec 2026 10:00:00 -0130"))
+        Assert.Equal(New Date(2026, 12, 15, 8, 45, 0), Abstract.CShared.getDateTimeFromCETTimeString("Tue, 15 Dec 2026 10:00:00 +0115 (CET)"))
+
+        Dim udl As String = Path.Combine(newFolder(), "b1.udl")
+        Abstract.CShared.createUDL(udl, Abstract.CShared.DBType.MSSQLServer, "a-long-server-name", "SBODEMOIT", "sa", "secret")
+        Abstract.CShared.createUDL(udl, Abstract.CShared.DBType.MSSQLServer, "s", "DB", "sa", "pw")
+        Assert.EndsWith("Initial Catalog=DB;Data Source=s", Text.Encoding.Unicode.GetString(File.ReadAllBytes(udl)))
     End Sub
 
     Private Class Listener

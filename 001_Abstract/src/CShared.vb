@@ -283,7 +283,8 @@ Friend Class CShared
             rightPart = Right(str, Len(str) - inStrCurrentPos)
             newStr = leftPart + Trim(plsHolders(i)) + rightPart
             str = newStr
-            inStrCurrentPos = InStr(inStrCurrentPos + 1, str, "@")
+            ' The search goes on after the inserted value, so an @ inside it is left as it is.
+            inStrCurrentPos = InStr(inStrCurrentPos + Len(Trim(plsHolders(i))), str, "@")
             i = i + 1
         Loop
 
@@ -368,8 +369,9 @@ Friend Class CShared
         fullFilename = StrReverse(fullFilename)
 
         ' Ricava l'estensione
-        idx = InStr(fullFilename, ".")
-        ' A nonzero InStr counts as True; with no dot the extension stays empty.
+        ' Only the file name is searched, so a dot in a folder name is no extension. A nonzero
+        ' InStr counts as True; with no dot the extension stays empty.
+        idx = InStr(fullFilename.Split(System.IO.Path.DirectorySeparatorChar)(0), ".")
         If idx Then
             extention = StrReverse(fullFilename.Substring(0, idx - 1))
             fullFilename = fullFilename.Substring(idx)
@@ -491,14 +493,15 @@ Friend Class CShared
         Dim cl As Calendar = CultureInfo.InvariantCulture.Calendar
         Dim timestamp As String
         Dim dataStr As String
-        Dim oggi As Date = Date.Today
+        ' The clock is read once, so date and time belong to the same moment.
+        Dim oggi As Date = Date.Now
 
         ' Data attuale
         dataStr = cl.GetYear(oggi) & "/" & Right("00" & cl.GetMonth(oggi), 2) & "/" & Right("00" & cl.GetDayOfMonth(oggi), 2)
 
         ' Ora attuale
-        timestamp = Right("00" & cl.GetHour(Date.Now), 2) & ":" & Right("00" & cl.GetMinute(Date.Now), 2) & ":" & _
-                                   Right("00" & cl.GetSecond(Date.Now), 2) & "." & Right("000" & cl.GetMilliseconds(Date.Now), 3)
+        timestamp = Right("00" & cl.GetHour(oggi), 2) & ":" & Right("00" & cl.GetMinute(oggi), 2) & ":" & _
+                                   Right("00" & cl.GetSecond(oggi), 2) & "." & Right("000" & cl.GetMilliseconds(oggi), 3)
 
 
         Return dataStr & " " & timestamp
@@ -552,7 +555,8 @@ Friend Class CShared
 
     ''' <summary>
     ''' "r" is the RFC 1123 layout ending in "GMT". Input ending in a numeric offset such as "+0200"
-    ''' is parsed as GMT and then shifted. If nothing parses, the default Date is returned.
+    ''' is local time at that offset, shifted back to GMT. If nothing parses, the default Date is
+    ''' returned.
     ''' </summary>
     Public Shared Function getDateTimeFromGMTTimeString(ByVal dtValue As String, Optional ByVal inLocalTime As Boolean = False) As Date
         getDateTimeFromGMTTimeString = New Date
@@ -574,9 +578,9 @@ Friend Class CShared
 
             ' Se non richiesta in local time
             If inLocalTime = False Then
-                ' Aggiunge da GMT ore e minuti
-                getDateTimeFromGMTTimeString = getDateTimeFromGMTTimeString.AddHours(Integer.Parse(dtValue.Substring(dtValue.LastIndexOf(" ") + 1, 3)))
-                getDateTimeFromGMTTimeString = getDateTimeFromGMTTimeString.AddMinutes(Integer.Parse(dtValue.Substring(dtValue.Length - 2)))
+                ' Toglie ore e minuti dell'offset, entrambi con il suo segno, per tornare a GMT
+                getDateTimeFromGMTTimeString = getDateTimeFromGMTTimeString.AddHours(-Integer.Parse(dtValue.Substring(dtValue.LastIndexOf(" ") + 1, 3)))
+                getDateTimeFromGMTTimeString = getDateTimeFromGMTTimeString.AddMinutes(-Integer.Parse(dtValue.Substring(dtValue.LastIndexOf(" ") + 1, 1) & dtValue.Substring(dtValue.Length - 2)))
                 Exit Function
             End If
 
@@ -618,9 +622,9 @@ Friend Class CShared
 
             ' Se non richiesta in local time
             If inLocalTime = False Then
-                ' Aggiunge da GMT ore e minuti
-                getDateTimeFromCETTimeString = getDateTimeFromCETTimeString.AddHours(Integer.Parse(ora.Substring(ora.LastIndexOf(" ") + 1, 3)))
-                getDateTimeFromCETTimeString = getDateTimeFromCETTimeString.AddMinutes(Integer.Parse(ora.Substring(ora.Length - 2)))
+                ' Toglie ore e minuti dell'offset, entrambi con il suo segno, per tornare a GMT
+                getDateTimeFromCETTimeString = getDateTimeFromCETTimeString.AddHours(-Integer.Parse(ora.Substring(ora.LastIndexOf(" ") + 1, 3)))
+                getDateTimeFromCETTimeString = getDateTimeFromCETTimeString.AddMinutes(-Integer.Parse(ora.Substring(ora.LastIndexOf(" ") + 1, 1) & ora.Substring(ora.Length - 2)))
                 Exit Function
             End If
 
@@ -662,6 +666,8 @@ Friend Class CShared
         Dim udlData As String
         Dim udlDataB() As Byte
 
+        ' A binary open keeps the old bytes past those written, so an older file goes first.
+        File.Delete(udlFilename)
         FileOpen(1, udlFilename, OpenMode.Binary, OpenAccess.Write)
 
         '1° Bytes Little-Endian

@@ -58,14 +58,15 @@ Public Class SharedEnvironment
     Public ReadOnly Property configIsDotNETStandard() As Boolean _
             Implements ISharedEnvironment.configIsDotNETStandard
         Get
-            ' After the one-argument constructor this field is Nothing.
-            If _configFileName.Length = 0 Then
+            ' After the one-argument constructor this field is Nothing, which Len reads as 0.
+            If Len(_configFileName) = 0 Then
                 Return False
             End If
             Dim arrName() As String
             Dim i As Integer
             arrName = _configFileName.Split("."c)
-            If arrName.GetUpperBound(0) = 2 Then
+            ' The name needs at least three parts: program, "exe" and "config".
+            If arrName.GetUpperBound(0) < 2 Then
                 Return False
             End If
             i = arrName.GetUpperBound(0)
