@@ -86,26 +86,42 @@ Public Class LauncherTests
                    "2026-12-01;R1;Vendita;Fattura 1;4001;100.00;A;1;P",
                    "2026-12-01;R1;Vendita;Fattura 1;2401;22.00;A;1;P",
                    "2026-12-02;R2;Acquisto;Fattura 9;F0001;61.00;A;2;F",
-                   "2026-12-02;R2;Acquisto;Fattura 9;5001;61.00;D;2;P")
+                   "2026-12-02;R2;Acquisto;Fattura 9;5001;61.00;D;2;P",
+                   "2026-12-03;R3;Giroconto;;1001;1234567.89;D;1;P",
+                   "2026-12-03;R3;Giroconto;;1002;1000000.00;A;1;P",
+                   "2026-12-03;R3;Giroconto;;4001;234567.89;A;1;P")
         importFile(folder, "other.txt", "not a journal entry file")
 
         runLauncher(folder)
 
-        Assert.Equal(2L, posted(folder))
+        Assert.Equal(3L, posted(folder))
         Assert.Equal("2026-12-01|Vendita|R1|Fattura 1|2", sql(companies, "SELECT RefDate || '|' || Memo || '|' || Ref1 || '|' || Ref2 || '|' || Series FROM OJDT WHERE TransId = 1"))
         Assert.Equal("1301 C0001 122 0|4001 4001 0 100|2401 2401 0 22",
                      sql(companies, "SELECT GROUP_CONCAT(Account || ' ' || ShortName || ' ' || CAST(Debit AS INTEGER) || ' ' || CAST(Credit AS INTEGER), '|') FROM JDT1 WHERE TransId = 1"))
         Assert.Equal("2201 F0001 0 61|5001 5001 61 0",
                      sql(companies, "SELECT GROUP_CONCAT(Account || ' ' || ShortName || ' ' || CAST(Debit AS INTEGER) || ' ' || CAST(Credit AS INTEGER), '|') FROM JDT1 WHERE TransId = 2"))
+        Assert.Equal("1234567.89", sql(companies, "SELECT printf('%.2f', Debit) FROM JDT1 WHERE TransId = 3 AND Account = '1001'"))
         Assert.Equal({"other.txt"}, filesIn(folder, "work"))
         Assert.EndsWith("_PN001.csv", Assert.Single(filesIn(folder, "archive")))
         Dim trace As String = traceOf(folder)
         Assert.Contains("<INFO> - />>> Committed transaction/", trace)
-        Assert.Contains("<INFO> - /Inserted '2' documents./", trace)
+        Assert.Contains("<INFO> - /Inserted '3' documents./", trace)
         Assert.Contains("<INFO> - /File archived in 'data/archive/", trace)
 
         runLauncher(folder)
         Assert.Contains("No file Journal Entry (PN*.csv) is present into work directory.", traceOf(folder))
+    End Sub
+
+    <Fact>
+    Public Sub ImportGoesOnWhenTheEventLogCannotBeOpened()
+        Dim folder As String = launcher()
+        company(Path.Combine(folder, "companies"), "DEV")
+        importFile(folder, "PN001.csv", HEADER_JE, "2026-12-01;R1;V;;1001;10.00;D;1;P", "2026-12-01;R1;V;;4001;10.00;A;1;P")
+
+        runLauncherWith("unknown", folder)
+
+        Assert.Equal(1L, posted(folder))
+        Assert.Empty(filesIn(folder, "work"))
     End Sub
 
     <Theory>
@@ -182,7 +198,7 @@ Public Class LauncherTests
     End Sub
 
     <Fact>
-    Public Sub OneArgumentRunImportsJournalEntries()
+    Public Sub InProcessRunImportsJournalEntriesAndRollsBackAFailedBalance()
         Dim folder As String = launcher()
         company(Path.Combine(folder, "companies"), "DEV")
         Dim startFolder As String = Environment.CurrentDirectory
@@ -192,14 +208,27 @@ Public Class LauncherTests
             Assert.True(MAppPlugIns.initLogManager("Repository.xml"))
             Dim app As New CommonLib.Application(CommonLib.Application.InterfaceType.Contabilita, "Repository.xml")
             B1LauncherJournalEntry.Application._config = CType(app.factoryInstance(CommonLib.Application.Instance.AppConfiguration), CommonLib.AppConfiguration)
-            Dim lnc As New LauncherPrimaNota(B1LauncherJournalEntry.Application._config,
-                                             CType(app.factoryInstance(CommonLib.Application.Instance.B1Connection), SAPbobsCOM.Company))
+            Dim cmp As SAPbobsCOM.Company = CType(app.factoryInstance(CommonLib.Application.Instance.B1Connection), SAPbobsCOM.Company)
+            Dim lnc As New LauncherPrimaNota(B1LauncherJournalEntry.Application._config, cmp)
             importFile(folder, "PN001.csv", HEADER_JE, "2026-12-01;R1;V;;1001;10.00;D;1;P", "2026-12-01;R1;V;;4001;10.00;A;1;P")
             Assert.True(lnc.run("data/work/PN001.csv"))
             Assert.Equal(1L, posted(folder))
+
+            importFile(folder, "PN_SALDI.csv", "header", "2026;11;11;03;;;8888;Ignoto;X;P;50.00;dare")
+            Assert.Throws(Of CommonLib.B1ApplicationException)(Function() lnc.run("data/work/PN_SALDI.csv", CommonLib.com.garnolio.b1.IImport.DocToImport.Balance))
+            Assert.False(cmp.InTransaction)
         Finally
             Environment.CurrentDirectory = startFolder
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub SharedHelpers()
+        Assert.Equal("Doc_4.txt", MELNOFEN_CShared.getNextUniqueName({"Doc_3.txt"}, "Doc", "txt", "_", False))
+
+        Dim drive As String = "", folder As String = "", name As String = "", ext As String = ""
+        MELNOFEN_CShared.splitFileName("/data.v2/in", drive, folder, name, ext)
+        Assert.Equal({"", "/data.v2/", "in", ""}, {drive, folder, name, ext})
     End Sub
 
 End Class

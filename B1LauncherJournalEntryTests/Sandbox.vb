@@ -95,9 +95,16 @@ Friend Module Sandbox
     ''' Runs the launcher copy in folder as its README says, and gives the event log it wrote.
     ''' </summary>
     Function runLauncher(folder As String, ParamArray args() As String) As String
+        Return runLauncherWith("local:" & Path.Combine(folder, "events"), folder, args)
+    End Function
+
+    ''' <summary>
+    ''' The same run, with the kind of event log (MONO_EVENTLOG_TYPE) given.
+    ''' </summary>
+    Function runLauncherWith(eventLogType As String, folder As String, ParamArray args() As String) As String
         Dim psi As New ProcessStartInfo("mono", String.Join(" ", {"B1LauncherJournalEntry.exe"}.Concat(args))) With {.WorkingDirectory = folder, .UseShellExecute = False}
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        psi.EnvironmentVariables("MONO_EVENTLOG_TYPE") = "local:" & Path.Combine(folder, "events")
+        psi.EnvironmentVariables("MONO_EVENTLOG_TYPE") = eventLogType
         Using p As Process = Process.Start(psi)
             p.WaitForExit()
         End Using

@@ -89,6 +89,7 @@ Public Class LauncherPrimaNota
 		
 		'Aggiunta dei clienti
 		Me._cmp.StartTransaction()
+		Try
 		If Me.addCounterparty(gruppiRegistrazioni("C"), Documento.TipiConto.Customer) = False Then
 			Me._cmp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
 			Return False
@@ -96,10 +97,10 @@ Public Class LauncherPrimaNota
 		For Each k As Registrazione In gruppiRegistrazioni("C").entries.Values
 			Dim importoD As Single = 0F
 			Dim importoA As Single = 0F
-			' The last operation is taken to be the counterparty line appended by
-			' addCounterparty, so it is left out of both the totals and the logged entry
-			' count.
-			For i As Integer = 0 To k.operazioni.Count - 2
+			' Only the file rows count: the counterparty line that addCounterparty appends,
+			' when the rows don't already net to zero, comes last and has no row.
+			Dim nRighe As Integer = k.operazioni.Values.Where(Function(o) o.row <> 0).Count
+			For i As Integer = 0 To nRighe - 1
 		 		If k.operazioni.Values(i).dareAvere = Documento.TipoRegistrazione.Dare Then
 					importoD += k.operazioni.Values(i).importo
 				Else
@@ -108,7 +109,7 @@ Public Class LauncherPrimaNota
 			Next
 			' The logged side is the counterparty's side, opposite to the larger total: Dare
 			' 100 and Avere 40 log 60 in Avere.
-			writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.INFO, String.Format("Successfully registered '{0}' type balance operations with B1 protocol '{1}' for '{2}' entries for a total value balanced of '{3}' euro in '{4}'.", Documento.TipiConto.Customer, k.protocolloB1, k.operazioni.Values.Count - 1, Math.Abs(importoD - importoA), IIf(importoD > importoA, Documento.TipoRegistrazione.Avere, Documento.TipoRegistrazione.Dare)))
+			writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.INFO, String.Format("Successfully registered '{0}' type balance operations with B1 protocol '{1}' for '{2}' entries for a total value balanced of '{3}' euro in '{4}'.", Documento.TipiConto.Customer, k.protocolloB1, nRighe, Math.Abs(importoD - importoA), IIf(importoD > importoA, Documento.TipoRegistrazione.Avere, Documento.TipoRegistrazione.Dare)))
 		Next k
 			
 		'Aggiunta dei fornitori
@@ -119,14 +120,15 @@ Public Class LauncherPrimaNota
 		For Each k As Registrazione In gruppiRegistrazioni("F").entries.Values
 			Dim importoD As Single = 0F
 			Dim importoA As Single = 0F
-			For i As Integer = 0 To k.operazioni.Count - 2
+			Dim nRighe As Integer = k.operazioni.Values.Where(Function(o) o.row <> 0).Count
+			For i As Integer = 0 To nRighe - 1
 		 		If k.operazioni.Values(i).dareAvere = Documento.TipoRegistrazione.Dare Then
 					importoD += k.operazioni.Values(i).importo
 				Else
 					importoA += k.operazioni.Values(i).importo
 				End If
 			Next
-			writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.INFO, String.Format("Successfully registered '{0}' type balance operations with B1 protocol '{1}' for '{2}' entries for a total value balanced of '{3}' euro in '{4}'.", Documento.TipiConto.Supplier, k.protocolloB1, k.operazioni.Values.Count - 1, Math.Abs(importoD - importoA), IIf(importoD > importoA, Documento.TipoRegistrazione.Avere, Documento.TipoRegistrazione.Dare)))
+			writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.INFO, String.Format("Successfully registered '{0}' type balance operations with B1 protocol '{1}' for '{2}' entries for a total value balanced of '{3}' euro in '{4}'.", Documento.TipiConto.Supplier, k.protocolloB1, nRighe, Math.Abs(importoD - importoA), IIf(importoD > importoA, Documento.TipoRegistrazione.Avere, Documento.TipoRegistrazione.Dare)))
 		Next k
 					
 		'Aggiunta dei partitari
@@ -137,17 +139,23 @@ Public Class LauncherPrimaNota
 		For Each k As Registrazione In gruppiRegistrazioni("P").entries.Values
 			Dim importoD As Single = 0F
 			Dim importoA As Single = 0F
-			For i As Integer = 0 To k.operazioni.Count - 2
+			Dim nRighe As Integer = k.operazioni.Values.Where(Function(o) o.row <> 0).Count
+			For i As Integer = 0 To nRighe - 1
 		 		If k.operazioni.Values(i).dareAvere = Documento.TipoRegistrazione.Dare Then
 					importoD += k.operazioni.Values(i).importo
 				Else
 					importoA += k.operazioni.Values(i).importo
 				End If
 			Next
-			writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.INFO, String.Format("Successfully registered '{0}' type balance operations with B1 protocol '{1}' for '{2}' entries for a total value balanced of '{3}' euro in '{4}'.", Documento.TipiConto.Account, k.protocolloB1, k.operazioni.Values.Count - 1, Math.Abs(importoD - importoA), IIf(importoD > importoA, Documento.TipoRegistrazione.Avere, Documento.TipoRegistrazione.Dare)))
+			writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.INFO, String.Format("Successfully registered '{0}' type balance operations with B1 protocol '{1}' for '{2}' entries for a total value balanced of '{3}' euro in '{4}'.", Documento.TipiConto.Account, k.protocolloB1, nRighe, Math.Abs(importoD - importoA), IIf(importoD > importoA, Documento.TipoRegistrazione.Avere, Documento.TipoRegistrazione.Dare)))
 		Next k
 		
 		Me._cmp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_Commit)
+		Catch Ex As Exception
+			' A posting that throws ends the transaction too, before the error goes on to the caller.
+			If Me._cmp.InTransaction Then Me._cmp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
+			Throw
+		End Try
 		
 		'Analisi delle registrazioni appena lavorate
 		Dim counter As Integer = 0
@@ -173,8 +181,8 @@ Public Class LauncherPrimaNota
 		' An empty group is logged and still counts as success.
 		If regs.entries.Keys.Count > 0 Then
 			For Each k As Registrazione In regs.entries.Values
-				Dim add_importoD As Single = 0F
-				Dim add_importoA As Single = 0F
+				Dim add_importoD As Decimal = 0D
+				Dim add_importoA As Decimal = 0D
 				For Each e As Operazione In k.operazioni.Values
 					If e.dareAvere = Documento.TipoRegistrazione.Dare Then
 						add_importoD += e.importo
@@ -277,9 +285,8 @@ Public Class LauncherPrimaNota
 			Dim counter As Integer = 0
 			For Each key As String In indexItems
 				Dim docToAdd As Registrazione = items(key)
-				' Saldi sums are built from Single values, so the balance is rounded to two
-				' decimals before the zero test; a residue such as 0.000001 counts as
-				' balanced. The journal-entry path compares the raw value.
+				' The balance is rounded to two decimals before the zero test. The
+				' journal-entry path compares the raw value.
 				If round2dec(docToAdd.balance) <> 0F Then
 					Throw New JournalEntryRegistrationUnbalanceException(docToAdd.row, docToAdd.numRegistrazione, docToAdd.balance)
 				End If
@@ -348,7 +355,7 @@ Public Class LauncherPrimaNota
 						.row = indexAct
 						.contoCoGe = fields(ID1_CONTO)
 						' The amount is parsed with the current culture's decimal separator.
-						.importo = Convert.ToSingle(fields(ID1_IMPOR))
+						.importo = Convert.ToDecimal(fields(ID1_IMPOR))
 						Select Case fields(ID1_DARAV)
 							Case "D"
 								.dareAvere = Documento.TipoRegistrazione.Dare
@@ -391,9 +398,9 @@ Public Class LauncherPrimaNota
 					Else
 						If Not codeDoc = regsDoc.numRegistrazione Then
 							addDocument = True
-							' The key is the registration date, without zero padding, plus the
-							' row where the entry starts. Keys are later sorted as text.
-							Dim key As String = regsDoc.dataReg.Year & regsDoc.dataReg.Month & regsDoc.dataReg.Day & "_" & regsDoc.row
+							' The key is the registration date plus the row where the entry starts,
+							' zero padded, so sorting the keys as text keeps date and file order.
+							Dim key As String = regsDoc.dataReg.Year & regsDoc.dataReg.Month.ToString("00") & regsDoc.dataReg.Day.ToString("00") & "_" & regsDoc.row.ToString("D10")
 							items.Add(key, regsDoc)
 							
 							regsDoc = New Registrazione(Me._cmp, codeDoc)
@@ -436,7 +443,7 @@ Public Class LauncherPrimaNota
 		
 		' The last entry has no following number to close it, so it is stored here.
 		If Not regsDoc Is Nothing Then
-			Dim key As String = regsDoc.dataReg.Year & regsDoc.dataReg.Month & regsDoc.dataReg.Day & "_" & regsDoc.row
+			Dim key As String = regsDoc.dataReg.Year & regsDoc.dataReg.Month.ToString("00") & regsDoc.dataReg.Day.ToString("00") & "_" & regsDoc.row.ToString("D10")
 			items.Add(key, regsDoc)
 		End If
 		
@@ -481,7 +488,7 @@ Public Class LauncherPrimaNota
 					Else
 						regsRow.contoCoGe = fields(ID2_CTSAP).Trim
 					End If
-					regsRow.importo = Convert.ToSingle(fields(ID2_SALDO).Trim)
+					regsRow.importo = Convert.ToDecimal(fields(ID2_SALDO).Trim)
 					Select Case fields(ID2_DAAVE).ToLower.Trim
 						Case "dare"
 							regsRow.dareAvere = Documento.TipoRegistrazione.Dare
@@ -570,7 +577,7 @@ Public Class LauncherPrimaNota
 				Catch Ex As System.ArgumentException
 					Throw New B1UpdateItemException("[Row " & indexAct & "] A '" & Me._docType.ToString & "' with code '" & codeDoc & "' is already present in importing file.")
 				Catch Ex As System.Collections.Generic.KeyNotFoundException
-					Throw New B1ApplicationException("[Row " & regsRow.row & "] For the registration '" & regsDoc.numRegistrazione & "' following error occurs for the B1 series '" & regsDoc.sezionaleB1 & "' corresponding to the SIV series '" & regsDoc.sezionaleSIV & "': '" & Ex.Message & "'. Please, verify configuration repository for section <CoGe>.")
+					Throw New B1ApplicationException("[Row " & regsRow.row & "] For the registration '" & codeDoc & "' following error occurs for the B1 series '" & regsDoc?.sezionaleB1 & "' corresponding to the SIV series '" & SEZIONALE_SIV_PER_IMPORT_SALDI & "': '" & Ex.Message & "'. Please, verify configuration repository for section <CoGe>.")
 				End Try
 				regsRow = Nothing
 			Else
@@ -628,8 +635,8 @@ Public Class LauncherPrimaNota
 			retVal = ""
 		Else
 			retVal = bp.DebitorAccount
-			If System.Runtime.InteropServices.Marshal.IsComObject(bp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(bp)
 		End If
+		If System.Runtime.InteropServices.Marshal.IsComObject(bp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(bp)
 		Return retVal
        End Function
 		
@@ -642,7 +649,7 @@ Public Class Operazione
 
 	Private _row As Integer
 	Private _coge As String
-	Private _imp As Single
+	Private _imp As Decimal
 	Private _da As Documento.TipoRegistrazione
 	Private _riconc As String = ""
 	Private _tpCnt As Documento.TipiConto
@@ -666,11 +673,11 @@ Public Class Operazione
 	End Property
 
 	
-	Public Property importo As Single
+	Public Property importo As Decimal
 		Get
 			Return Me._imp
 		End Get
-		Set(value As Single)
+		Set(value As Decimal)
 			Me._imp = value
 		End Set
 	End Property

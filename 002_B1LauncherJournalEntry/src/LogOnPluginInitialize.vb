@@ -183,8 +183,8 @@ Module MAppPlugIns
     End Function
 
     ''' <summary>
-    ''' A SecurityException is rethrown with only its message. Other construction errors are
-    ''' reported through this same method with ERR_FREE.
+    ''' A SecurityException is rethrown with only its message. Other construction errors leave
+    ''' no event log to write to, so the event is dropped.
     ''' </summary>
     Public Sub writeSystemEventLog(level As CommonLib.NotifyEventLog.SystemEventErrorLevel, errCode As Long, errMsg As String)
         Dim log As Abstract.MessageManager.INotifyMessage = Nothing
@@ -194,7 +194,7 @@ Module MAppPlugIns
         Catch secEx As Security.SecurityException
             Throw New Security.SecurityException(secEx.Message)
         Catch ex As Exception
-            writeSystemEventLog(CommonLib.NotifyEventLog.SystemEventErrorLevel.failure, ERR_FREE, String.Format(ERR_FREE_MSG, ex.Message))
+            Return
         End Try
         Dim serr As Abstract.MessageManager.ILastError =
             MELNOFEN_MError.manualErrorAttrib(errCode, errMsg, MELNOFEN_CShared.getAssemblyName, level, 0)

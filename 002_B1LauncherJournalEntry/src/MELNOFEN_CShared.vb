@@ -87,7 +87,7 @@ Public Class MELNOFEN_CShared
 			'Charater array for the string to write into file
 			_binaryArray = enc.GetBytes(record & vbCrLf)
 
-			Dim fsWrite As IO.FileStream = New IO.FileStream( _
+			Using fsWrite As IO.FileStream = New IO.FileStream( _
 				filename, _
 				mode, _
 				IO.FileAccess.Write)
@@ -99,6 +99,7 @@ Public Class MELNOFEN_CShared
 			_binaryArray = Nothing
 			sw.Close()
 			fsWrite.Close()
+			End Using
 			GC.Collect()
 			Return True
 
@@ -122,7 +123,7 @@ Public Class MELNOFEN_CShared
 		Dim _binaryArray As Byte()
 
 		Try
-			Dim fsRead As IO.FileStream = New IO.FileStream( _
+			Using fsRead As IO.FileStream = New IO.FileStream( _
 				filename, _
 				IO.FileMode.Open, _
 				IO.FileAccess.Read)
@@ -132,6 +133,7 @@ Public Class MELNOFEN_CShared
 			_binaryArray = sw.ReadBytes(fsRead.Length)
 			sw.Close()
 			fsRead.Close()
+			End Using
 
 			Dim encString As New System.Text.ASCIIEncoding
 			record = encString.GetString(_binaryArray, 0, _binaryArray.GetUpperBound(0) + 1)
@@ -157,16 +159,17 @@ Public Class MELNOFEN_CShared
 	Public Shared Function getTimestamp() As String
 		Dim calendar As System.Globalization.Calendar = _
 			System.Globalization.CultureInfo.InvariantCulture.Calendar
-		Dim today As DateTime = DateTime.Today
+		' The clock is read once, so date and time belong to the same moment.
+		Dim today As DateTime = DateTime.Now
 		Dim dtString, diString As String
 
 		dtString = calendar.GetYear(today) & "/" & _
 			Right("00" & calendar.GetMonth(today), 2) & "/" & _
 			Right("00" & calendar.GetDayOfMonth(today), 2)
-		diString = Right("00" & calendar.GetHour(DateTime.Now), 2) & ":" & _
-			Right("00" & calendar.GetMinute(DateTime.Now), 2) & ":" & _
-			Right("00" & calendar.GetSecond(DateTime.Now), 2) & "." & _
-			Right("000" & calendar.GetMilliseconds(DateTime.Now), 3)
+		diString = Right("00" & calendar.GetHour(today), 2) & ":" & _
+			Right("00" & calendar.GetMinute(today), 2) & ":" & _
+			Right("00" & calendar.GetSecond(today), 2) & "." & _
+			Right("000" & calendar.GetMilliseconds(today), 3)
 
 		Return dtString & " " & diString
 
@@ -226,7 +229,8 @@ Public Class MELNOFEN_CShared
 
 				fullFilename = StrReverse(fullFilename)
 				' Gestione "extension"
-				pos = InStr(fullFilename, ".")
+				' Only the file name is searched, so a dot in a folder name is no extension.
+				pos = InStr(fullFilename.Split(System.IO.Path.DirectorySeparatorChar)(0), ".")
 				If pos Then
 					extention = StrReverse(fullFilename.Substring(0, pos - 1))
 					'1.Erotne\C<-- 2, il punto va tagliato "-1"
@@ -401,7 +405,8 @@ Public Class MELNOFEN_CShared
 				End If
 			End If
 		Next
-		' If the only match is the bare name, numbering starts at 1.
+		' If the only match is the bare name, numbering starts at 1. If it is a numbered name,
+		' stopHole is False here and the next number follows it.
 		If counter = 1 Then
 			If j(0).Equals("") Then
 				getNextUniqueName = rootName & counterSep & "1"
@@ -409,7 +414,7 @@ Public Class MELNOFEN_CShared
 					getNextUniqueName = getNextUniqueName & extentionSep
 				End If
 			Else
-				getNextUniqueName = rootName
+				getNextUniqueName = rootName & counterSep & (CInt(j(0)) + 1) & extentionSep
 			End If
 
 			Return getNextUniqueName

@@ -24,7 +24,7 @@ Module MELNOFEN_MShared
 		Dim _binaryArray As Byte()
 
 		Try
-			Dim fsRead As System.IO.FileStream = New System.IO.FileStream( _
+			Using fsRead As System.IO.FileStream = New System.IO.FileStream( _
 				filename, _
 				System.IO.FileMode.Open, _
 				System.IO.FileAccess.Read)
@@ -34,6 +34,7 @@ Module MELNOFEN_MShared
 			_binaryArray = sw.ReadBytes(fsRead.Length)
 			sw.Close()
 			fsRead.Close()
+			End Using
 
 			Dim encString As New System.Text.ASCIIEncoding
 			record = encString.GetString(_binaryArray, 0, _binaryArray.GetUpperBound(0) + 1)

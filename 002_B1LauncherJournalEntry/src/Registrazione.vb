@@ -35,8 +35,8 @@ Public Class Registrazione
 	''' Dare rows subtract and the others add, so a balanced entry returns 0. Dare 150 against
 	''' 100 on the other side gives -50.
 	''' </summary>
-	Function balance() As Single
-		Dim importoBal As Single = 0
+	Function balance() As Decimal
+		Dim importoBal As Decimal = 0
 
 		For Each opr As Operazione In operazioni.Values
 			If opr.dareAvere = Documento.TipoRegistrazione.Dare Then
