@@ -82,6 +82,11 @@ Public Class CommonLibTests
         app = New CommonLib.Application(InterfaceType.Contabilita, repository(folder, "importFailedPathActive=no"))
         Assert.Equal("", app.moveFileInFailed(work))
         Assert.True(File.Exists(work))
+
+        Directory.Delete(Path.Combine(folder, "data", "archive"), True)
+        File.WriteAllText(Path.Combine(folder, "data", "archive"), "not a folder")
+        Assert.ThrowsAny(Of Exception)(Function() app.moveFileInArchive(work))
+        Assert.True(File.Exists(work))
     End Sub
 
     <Fact>
@@ -150,11 +155,14 @@ Public Class CommonLibTests
         Dim drive As String = "", folder As String = "", name As String = "", ext As String = ""
         MELNOFEN_CShared.splitFileName("C:/data/in.txt", drive, folder, name, ext)
         Assert.Equal({"C", "/data/", "in", "txt"}, {drive, folder, name, ext})
+        MELNOFEN_CShared.splitFileName("/data.v2/in", drive, folder, name, ext)
+        Assert.Equal({"", "/data.v2/", "in", ""}, {drive, folder, name, ext})
 
         Dim brothers() As String = {"Doc.txt", "Doc_1.txt", "Doc_3.txt"}
         Assert.Equal("Doc_2.txt", MELNOFEN_CShared.getNextUniqueName(brothers, "Doc", "txt", "_"))
         Assert.Equal("Doc_4.txt", MELNOFEN_CShared.getNextUniqueName(brothers, "Doc", "txt", "_", False))
         Assert.Equal("Other.txt", MELNOFEN_CShared.getNextUniqueName(brothers, "Other", ".txt", "_"))
+        Assert.Equal("Doc_4.txt", MELNOFEN_CShared.getNextUniqueName({"Doc_3.txt"}, "Doc", "txt", "_", False))
     End Sub
 
 End Class

@@ -90,9 +90,12 @@ Public Class Application
                                _cfg.importAbsolutePath & _cfg.importArchivePath, _
                                nowStr, _
                                filename, fileExt)
+        ' A failed move throws, so the file is not reported as archived while it stays in the
+        ' work folder.
         Try
             My.Computer.FileSystem.MoveFile(fromFilename, toFilename)
         Catch ex As Exception
+            Throw
         End Try
         Return toFilename
     End Function

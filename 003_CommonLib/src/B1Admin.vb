@@ -104,7 +104,10 @@ Public Class B1Admin
     Private Function existWizTable() As Boolean
         Dim tblMd As SAPbobsCOM.UserTablesMD
         tblMd = _cmp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserTables)
-        Return tblMd.GetByKey(TBL_WIZOADM)
+        ' Released at once, so it is no longer alive when createWizTable adds the table.
+        Dim found As Boolean = tblMd.GetByKey(TBL_WIZOADM)
+        If System.Runtime.InteropServices.Marshal.IsComObject(tblMd) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(tblMd)
+        Return found
     End Function
 
     ''' <summary>
@@ -136,8 +139,9 @@ Public Class B1Admin
 
         If lRetCode <> 0 Then
             If System.Runtime.InteropServices.Marshal.IsComObject(tblMd) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(tblMd)
-            _cmp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
+            ' The error is read before the rollback, which is a DI API call of its own.
             _cmp.GetLastError(lErr, sErr)
+            _cmp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
 
             Return False
 
@@ -147,9 +151,8 @@ Public Class B1Admin
             If System.Runtime.InteropServices.Marshal.IsComObject(tblMd) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(tblMd)
 
             If Not addField(FLD_ENVIR, FLD_ENVIR_DESC, FLD_ENVIR_SIZE, lErr, sErr) Then
-                If System.Runtime.InteropServices.Marshal.IsComObject(tblMd) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(tblMd)
-                _cmp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
                 _cmp.GetLastError(lErr, sErr)
+                _cmp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
 
                 Return False
             End If

@@ -101,7 +101,8 @@ Module MApplication
 
 
     ''' <summary>
-    ''' Writes the message to the system event log under this assembly's name.
+    ''' Writes the message to the system event log under this assembly's name. When the event log
+    ''' can't be opened, for a reason other than security, the message is dropped.
     ''' </summary>
     Public Sub writeSystemEventLog(ByVal level As SystemEventErrorLevel, ByVal errCode As Long, ByVal errMsg As String)
 
@@ -119,8 +120,7 @@ Module MApplication
             ' message.
             Throw New Security.SecurityException(exSec.Message)
         Catch ex As Exception
-            writeSystemEventLog(SystemEventErrorLevel.failure, ERR_FREE, String.Format(ERR_FREE_MSG, _
-                                      ex.Message))
+            Return
         End Try
 
         ' The level is passed as its integer value.

@@ -84,12 +84,13 @@ Public Class MELNOFEN_CShared
         Dim buffer() As Byte
         Try
             buffer = aenc.GetBytes(record & vbCrLf)
-            Dim fs As New System.IO.FileStream(filename, mode, IO.FileAccess.Write)
+            Using fs As New System.IO.FileStream(filename, mode, IO.FileAccess.Write)
             Dim w As New IO.BinaryWriter(fs)
             w.Write(buffer, 0, buffer.Length)
             buffer = Nothing
             w.Close()
             fs.Close()
+            End Using
             GC.Collect()
             Return True
         Catch ex As Exception
@@ -102,7 +103,7 @@ Public Class MELNOFEN_CShared
     ''' </summary>
     Public Shared Function asciiFile2Str(ByVal filename As String, ByRef record As String) As Boolean
         Try
-            Dim fs As New System.IO.FileStream(filename, FileMode.Open, FileAccess.Read)
+            Using fs As New System.IO.FileStream(filename, FileMode.Open, FileAccess.Read)
             Dim r As New IO.BinaryReader(fs)
             Dim buffer As Byte() = r.ReadBytes(CInt(fs.Length))
 
@@ -114,6 +115,7 @@ Public Class MELNOFEN_CShared
             ' becomes "".
             record = ae.GetString(buffer, 0, buffer.GetUpperBound(0) + 1)
             buffer = Nothing
+            End Using
             GC.Collect()
             Return True
         Catch ex As Exception
@@ -123,18 +125,19 @@ Public Class MELNOFEN_CShared
     End Function
 
     ''' <summary>
-    ''' Produces "yyyy/MM/dd HH:mm:ss.fff". Each part after the date reads the clock on its own.
+    ''' Produces "yyyy/MM/dd HH:mm:ss.fff". The clock is read once, so date and time belong to the
+    ''' same moment.
     ''' </summary>
     Public Shared Function getTimestamp() As String
         Dim oC As Calendar = System.Globalization.CultureInfo.InvariantCulture.Calendar
-        Dim sD As Date = System.DateTime.Today
+        Dim sD As Date = System.DateTime.Now
         Dim sData As String = oC.GetYear(sD) & "/" & _
             Right("00" & oC.GetMonth(sD), 2) & "/" & _
             Right("00" & oC.GetDayOfMonth(sD), 2)
 
 
-        Dim sTime As String = Right("00" & oC.GetHour(Date.Now), 2) & ":" & Right("00" & oC.GetMinute(Date.Now), 2) & ":" _
-            & Right("00" & oC.GetSecond(Date.Now), 2) & "." & Right("000" & oC.GetMilliseconds(Date.Now), 3)
+        Dim sTime As String = Right("00" & oC.GetHour(sD), 2) & ":" & Right("00" & oC.GetMinute(sD), 2) & ":" _
+            & Right("00" & oC.GetSecond(sD), 2) & "." & Right("000" & oC.GetMilliseconds(sD), 3)
         Return sData & " " & sTime
 
     End Function
@@ -171,9 +174,9 @@ Public Class MELNOFEN_CShared
             End If
         End If
         ' The string is reversed, so the first "." and separator found are the last ones in the
-        ' original name.
+        ' original name. The "." is looked for in the file name only, not in a folder name.
         fullFilename = StrReverse(fullFilename)
-        Dim i As Integer = InStr(fullFilename, ".")
+        Dim i As Integer = InStr(fullFilename.Split(System.IO.Path.DirectorySeparatorChar)(0), ".")
         If i <> 0 Then
             extention = StrReverse(fullFilename.Substring(0, i - 1))
             fullFilename = fullFilename.Substring(i)
@@ -305,13 +308,13 @@ Public Class MELNOFEN_CShared
                 End If
             Next
             ' A single match means either only the bare root exists, so counter 1 follows, or only
-            ' one numbered name exists, so the bare root is free.
+            ' one numbered name exists, when stopHole is False, so its counter + 1 follows.
             If j = 1 Then
                 If xCndx(0).Equals("") Then
                     newname = rootName & counterSep & "1"
                     If plusExtention Then newname = newname & ext
                 Else
-                    newname = rootName
+                    newname = rootName & counterSep & (CInt(xCndx(0)) + 1)
                     If plusExtention Then newname = newname & ext
                 End If
             Else
