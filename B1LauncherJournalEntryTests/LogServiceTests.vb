@@ -86,4 +86,16 @@ Public Class LogServiceTests
         Assert.Throws(Of GARNOLIOLogService.ProgramNameUndefException)(Function() New TalmeDor.Trace("t.log", "", True, True))
     End Sub
 
+    <Fact>
+    Public Sub TalmeDorUnicodeFiles()
+        Dim file As String = Path.Combine(newFolder(), "u.txt")
+        Dim record As String = Nothing
+        IO.File.WriteAllBytes(file, Text.Encoding.Unicode.GetBytes("ab"))
+        Assert.True(TalmeDor.MShared.unicodeFile2Str(file, record))
+        Assert.Equal("ab", record)
+
+        Assert.True(TalmeDor.MShared.Str2UnicodeFile(file, "a", Text.Encoding.BigEndianUnicode))
+        Assert.Equal({0, &H61}, IO.File.ReadAllBytes(file).Select(Function(b) CInt(b)))
+    End Sub
+
 End Class

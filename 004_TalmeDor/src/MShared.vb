@@ -55,6 +55,7 @@ IO.Path.DirectorySeparatorChar
             ' are written.
             Dim buf(s.Length) As Byte
             s.Read(buf, 0, s.Length)
+            s.Close()
             Dim fs As IO.FileStream = IO.File.Create(tempFile)
             fs.Write(buf, 0, s.Length)
             fs.Close()
@@ -125,10 +126,9 @@ IO.Path.DirectorySeparatorChar
             fsin.Close()
             Dim enc As New System.Text.UnicodeEncoding
 
-            ' The count is Length - 2, so the last two bytes are not decoded: a 10-byte file
-            ' yields 4 characters. A 0- or 1-byte file gives a negative count, which throws, so
-            ' the function returns False.
-            record = enc.GetString(buffer, 0, buffer.GetUpperBound(0) - 1)
+            ' The count equals buffer.Length, so every byte is decoded: a 10-byte file yields 5
+            ' characters.
+            record = enc.GetString(buffer, 0, buffer.GetUpperBound(0) + 1)
             buffer = Nothing
             GC.Collect()
             Return True
@@ -250,16 +250,19 @@ IO.Path.DirectorySeparatorChar
 
         Dim enc As System.Text.Encoding = Nothing
 
-        ' Any encoding name not listed leaves enc as Nothing; GetBytes then throws and the
-        ' function returns False.
-        Select Case utfType.EncodingName()
-            Case "Unicode"
+        ' The code page, unlike the display name, doesn't change with the UI language. Any code
+        ' page not listed leaves enc as Nothing; GetBytes then throws and the function returns
+        ' False.
+        Select Case utfType.CodePage
+            Case 1200
                 enc = System.Text.Encoding.Unicode
-            Case "Unicode (UTF-32)"
+            Case 1201
+                enc = System.Text.Encoding.BigEndianUnicode
+            Case 12000
                 enc = System.Text.Encoding.UTF32
-            Case "Unicode (UTF-7)"
+            Case 65000
                 enc = System.Text.Encoding.UTF7
-            Case "Unicode (UTF-8)"
+            Case 65001
                 enc = System.Text.Encoding.UTF8
         End Select
 
