@@ -55,9 +55,9 @@ IO.Path.DirectorySeparatorChar
             ' are written.
             Dim buf(s.Length) As Byte
             s.Read(buf, 0, s.Length)
-            s.Close()
             Dim fs As IO.FileStream = IO.File.Create(tempFile)
             fs.Write(buf, 0, s.Length)
+            s.Close()
             fs.Close()
             Return tempFile
         End If
