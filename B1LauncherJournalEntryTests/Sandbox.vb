@@ -21,7 +21,7 @@ Friend Module Sandbox
     ''' A copy of the built launcher, with its Plug-Ins, sample repository and the sample's folders.
     ''' </summary>
     Function launcher() As String
-        Dim built As String = Path.GetFullPath(Path.Combine(binDir, "..", "..", "..", "..", "002_B1LauncherJournalEntry", "src", "bin",
+        Dim built As String = Path.GetFullPath(Path.Combine(binDir, "..", "..", "..", "..", "B1LauncherJournalEntry", "bin",
                                                         Path.GetFileName(Path.GetDirectoryName(binDir)), "net48"))
         Dim folder As String = newFolder()
         For Each f As String In Directory.GetFiles(built).Concat(Directory.GetFiles(Path.Combine(built, "Plug-Ins")))
