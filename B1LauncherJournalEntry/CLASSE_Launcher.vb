@@ -109,7 +109,7 @@ Public Class LauncherPrimaNota
 			Next
 			' The logged side is the counterparty's side, opposite to the larger total: Dare
 			' 100 and Avere 40 log 60 in Avere.
-			writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.INFO, String.Format("Successfully registered '{0}' type balance operations with B1 protocol '{1}' for '{2}' entries for a total value balanced of '{3}' euro in '{4}'.", Documento.TipiConto.Customer, k.protocolloB1, nRighe, Math.Abs(importoD - importoA), IIf(importoD > importoA, Documento.TipoRegistrazione.Avere, Documento.TipoRegistrazione.Dare)))
+			writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.info, String.Format(MSG_IMPORT_SUMMARY_BALANCE_REGISTRATION_MSG, Documento.TipiConto.Customer, k.protocolloB1, nRighe, Math.Abs(importoD - importoA), IIf(importoD > importoA, Documento.TipoRegistrazione.Avere, Documento.TipoRegistrazione.Dare)))
 		Next k
 			
 		'Aggiunta dei fornitori
@@ -128,7 +128,7 @@ Public Class LauncherPrimaNota
 					importoA += k.operazioni.Values(i).importo
 				End If
 			Next
-			writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.INFO, String.Format("Successfully registered '{0}' type balance operations with B1 protocol '{1}' for '{2}' entries for a total value balanced of '{3}' euro in '{4}'.", Documento.TipiConto.Supplier, k.protocolloB1, nRighe, Math.Abs(importoD - importoA), IIf(importoD > importoA, Documento.TipoRegistrazione.Avere, Documento.TipoRegistrazione.Dare)))
+			writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.info, String.Format(MSG_IMPORT_SUMMARY_BALANCE_REGISTRATION_MSG, Documento.TipiConto.Supplier, k.protocolloB1, nRighe, Math.Abs(importoD - importoA), IIf(importoD > importoA, Documento.TipoRegistrazione.Avere, Documento.TipoRegistrazione.Dare)))
 		Next k
 					
 		'Aggiunta dei partitari
@@ -147,7 +147,7 @@ Public Class LauncherPrimaNota
 					importoA += k.operazioni.Values(i).importo
 				End If
 			Next
-			writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.INFO, String.Format("Successfully registered '{0}' type balance operations with B1 protocol '{1}' for '{2}' entries for a total value balanced of '{3}' euro in '{4}'.", Documento.TipiConto.Account, k.protocolloB1, nRighe, Math.Abs(importoD - importoA), IIf(importoD > importoA, Documento.TipoRegistrazione.Avere, Documento.TipoRegistrazione.Dare)))
+			writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.info, String.Format(MSG_IMPORT_SUMMARY_BALANCE_REGISTRATION_MSG, Documento.TipiConto.Account, k.protocolloB1, nRighe, Math.Abs(importoD - importoA), IIf(importoD > importoA, Documento.TipoRegistrazione.Avere, Documento.TipoRegistrazione.Dare)))
 		Next k
 		
 		Me._cmp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_Commit)
@@ -169,7 +169,7 @@ Public Class LauncherPrimaNota
 			sumImportoD += k.totImportoD
 			sumImportoA += k.totImportoA
 		Next
-		writeTrace(Abstract.LogManager.ILogTrace.TraceLevels.INFO, String.Format("Summary for registered document: '{0}' entries. Dare='{1}' euro / Avere='{2}' euro", counter, sumImportoD, sumImportoA))
+		writeTrace(Abstract.LogManager.ILogTrace.TraceLevels.info, String.Format(MSG_IMPORT_FINAL_BALANCE_REGISTRATION_MSG, counter, sumImportoD, sumImportoA))
 		
 		Return True
 		
@@ -209,7 +209,7 @@ Public Class LauncherPrimaNota
 				Return retval
 			End If
 		Else
-			writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.INFO, String.Format("'{0}': No entry found for registration.", tipoConto))
+			writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.info, String.Format(MSG_IMPORT_NO_REGISTRATION_FOUND_MSG, tipoConto))
 		End If
 
 		Return retval
@@ -235,7 +235,7 @@ Public Class LauncherPrimaNota
 		
 		'Aggiunge registrazioni a B1
 		Me._cmp.StartTransaction()
-		writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.INFO, String.Format("Started transaction."))
+		writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.info, String.Format(MSG_IMPORT_TRANSACTION_STARTED_MSG))
 		Try
 			Dim counter As Integer = 0
 			For Each key As String In indexItems
@@ -250,16 +250,16 @@ Public Class LauncherPrimaNota
 			Next key
 			If Me._cmp.InTransaction Then
 				Me._cmp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_Commit)
-				writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.INFO, String.Format(">>> Committed transaction"))
+				writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.info, String.Format(MSG_IMPORT_TRANSACTION_COMMITTED_MSG))
 			End If
-			writeTrace(Abstract.LogManager.ILogTrace.TraceLevels.INFO, String.Format("Inserted '{0}' documents.", counter))
+			writeTrace(Abstract.LogManager.ILogTrace.TraceLevels.info, String.Format(MSG_IMPORT_ITEM_SUCCESSFULLY_COUNTER_MSG, counter))
 
 		Catch Ex As Exception
 			' The rollback happens before the exception is rewrapped, and only the message is
 			' kept.
 			If Me._cmp.InTransaction Then
 				Me._cmp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
-				writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.critical, String.Format(">>> Rollbacked transaction"))
+				writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.critical, String.Format(MSG_IMPORT_TRANSACTION_ROLLBACKED_MSG))
 			End If
 			Throw New B1ApplicationException(Ex.Message)
 			
@@ -570,7 +570,7 @@ Public Class LauncherPrimaNota
 					' posts nothing.
 					If regsRow.contoCoGe = "" Then
 						'Gestione errore poichè il B1 code non ancora importato da FXB
-						writeTrace(Abstract.LogManager.ILogTrace.TraceLevels.WARNING, String.Format("[Row {0}] For the SIV {1} {2} the corresponding B1 code is missing on importing record.", indexAct, regsRow.tipoConto, fields(ID2_MSSIV) & "/" & fields(ID2_CCSIV) & "/" & fields(ID2_CTSIV)))
+						writeTrace(Abstract.LogManager.ILogTrace.TraceLevels.warning, String.Format(ERR_IMPORT_B1_CODE_MISSING_MSG, indexAct, regsRow.tipoConto, fields(ID2_MSSIV) & "/" & fields(ID2_CCSIV) & "/" & fields(ID2_CTSIV)))
 						Return Nothing
 					End If
 					regsDoc.addOperazione(regsRow)

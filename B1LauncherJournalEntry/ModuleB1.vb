@@ -29,8 +29,8 @@ Module ModuleB1
 		Application._config = Nothing
 		Try
 			Call writeSystemEventLog( _
-				CommonLib.NotifyEventLog.SystemEventErrorLevel.information, 9001, _
-				String.Format("*** Start Journal Entries import process ***"))
+				CommonLib.NotifyEventLog.SystemEventErrorLevel.information, MSG_FEEDBACK_START_PROCESS_APPLICATION, _
+				String.Format(MSG_FEEDBACK_START_PROCESS_APPLICATION_MSG))
 
 			Dim createdNew As Boolean
 			' When createdNew is False another process already owns the name, so this one exits
@@ -38,8 +38,8 @@ Module ModuleB1
 			mutex = New System.Threading.Mutex(True, MELNOFEN_CShared.getAssemblySimpleName, createdNew)
 			If createdNew = False Then
 				Call writeSystemEventLog( _
-					CommonLib.NotifyEventLog.SystemEventErrorLevel.information, 6130, _
-					String.Format("'{0}' already running. This instance will be closed.", MELNOFEN_CShared.getAssemblySimpleName))
+					CommonLib.NotifyEventLog.SystemEventErrorLevel.information, ERR_APP_SINGLE_INSTANCE, _
+					String.Format(ERR_APP_SINGLE_INSTANCE_MSG, MELNOFEN_CShared.getAssemblySimpleName))
 
 				Return
 			End If
@@ -53,14 +53,14 @@ Module ModuleB1
 			' so a missing key and an empty one both stop here.
 			If cfgKey = "" Then
 				Call writeSystemEventLog( _
-					CommonLib.NotifyEventLog.SystemEventErrorLevel.failure, 6001, _
-					String.Format("Parameter '{0}' missing in file '{1}'.", "config", MELNOFEN_CShared.getAssemblyName & ".config"))
+					CommonLib.NotifyEventLog.SystemEventErrorLevel.failure, ERR_CONFIGURATION_MISSING_PARAM, _
+					String.Format(ERR_CONFIGURATION_MISSING_PARAM_MSG, "config", MELNOFEN_CShared.getAssemblyName & ".config"))
 
 				Return
 			End If
 			Call writeSystemEventLog( _
-				CommonLib.NotifyEventLog.SystemEventErrorLevel.information, 9002, _
-				String.Format("Configuration repository: '{0}'", cfgKey))
+				CommonLib.NotifyEventLog.SystemEventErrorLevel.information, MSG_FEEDBACK_REPOSITORY_OK, _
+				String.Format(MSG_FEEDBACK_REPOSITORY_OK_MSG, cfgKey))
 
 
 			If initLogManager(cfgKey) = Nothing Then
@@ -78,8 +78,8 @@ Module ModuleB1
 			' If the factory does not return an AppConfiguration, TryCast yields Nothing and this
 			' line throws, ending in the generic handler below.
 			Call writeSystemEventLog( _
-				CommonLib.NotifyEventLog.SystemEventErrorLevel.information, 9004, _
-				String.Format("Required connection to company '{0}' for '{1}' environment.", Application._config.companyDB, Application._config.cmpEnvironment))
+				CommonLib.NotifyEventLog.SystemEventErrorLevel.information, MSG_FEEDBACK_ENV_IN_CONFIG, _
+				String.Format(MSG_FEEDBACK_ENV_IN_CONFIG_MSG, Application._config.companyDB, Application._config.cmpEnvironment))
 
 			m_B1Connection = _
 				TryCast(Application._commonApp.factoryInstance(Instance.B1Connection), Company)
@@ -89,8 +89,8 @@ Module ModuleB1
 			' Trace logging could not be started, so the failure is reported only to the system
 			' event log.
 			Call writeSystemEventLog( _
-				CommonLib.NotifyEventLog.SystemEventErrorLevel.failure, 6004, _
-				String.Format("Error loading trace plugin '{0}' with configuration key '{1}': '{2}'", _
+				CommonLib.NotifyEventLog.SystemEventErrorLevel.failure, ERR_CONFIGURATION_TRACE_PLUGINS_NOT_LOADED, _
+				String.Format(ERR_CONFIGURATION_TRACE_PLUGINS_NOT_LOADED_MSG, _
 				MAppPlugIns.plugIns.Keys.ElementAtOrDefault(0), _
 				System.Configuration.ConfigurationManager.AppSettings("config"), _
 				ex1.Message))
@@ -99,8 +99,8 @@ Module ModuleB1
 		Catch ex As Exception
 			Call writeSystemEventLog( _
 				CommonLib.NotifyEventLog.SystemEventErrorLevel.failure, _
-				5004, _
-				String.Format("{0}", ex.Message))
+				ERR_FREE, _
+				String.Format(ERR_FREE_MSG, ex.Message))
 
 			Return
 
@@ -111,14 +111,14 @@ Module ModuleB1
 		Try
 			Call writeTrace( _
 				Abstract.LogManager.ILogTrace.TraceLevels.info, _
-				String.Format("### Starting new import..."))
+				String.Format(MSG_IMPORT_STARTING_NEW_IMPORT_MSG))
 
 			Dim tipoEnvironment As CommonLib.B1Admin.TipiEnvironment
 			tipoEnvironment = New CommonLib.B1Admin(m_B1Connection).checkEnvironment(Application._config.cmpEnvironment)
 
 			Call writeTrace( _
 				Abstract.LogManager.ILogTrace.TraceLevels.info, _
-					String.Format("Import running db '{0}' on '{1}' environment.", _
+					String.Format(MSG_IMPORT_RUN_ON_ENV_TYPE_MSG, _
 								Application._config.companyDB, tipoEnvironment))
 
 		Catch ex As Exception
@@ -133,7 +133,7 @@ Module ModuleB1
 		'** Ciclo di import del singolo database
 		Try
 			Call writeTrace(Abstract.LogManager.ILogTrace.TraceLevels.info, _
-				String.Format("*** Start Journal Entries import process ***"))
+				String.Format(MSG_IMPORT_APPLICATION_START_MSG))
 
 			Dim localPrimaNota As LauncherPrimaNota = New LauncherPrimaNota(Application._config, m_B1Connection)
 
@@ -160,10 +160,10 @@ Module ModuleB1
 			' deactivated.
 			If Not failedFile.Equals("") Then
 				Call writeTrace(Abstract.LogManager.ILogTrace.TraceLevels.warning, _
-				String.Format("File failed archived in '{0}'.", failedFile))
+				String.Format(MSG_IMPORT_ARCHIVE_FAILED_FILE_MSG, failedFile))
 			Else
 				Call writeTraceActivity(Abstract.LogManager.ILogTrace.TraceLevels.warning, _
-						  String.Format("File failed not archived because deactivated."))
+						  String.Format(MSG_IMPORT_ARCHIVE_FAILED_FILE_DEACTIVE_MSG))
 			End If
 		End Try
 
@@ -178,14 +178,14 @@ Module ModuleB1
 		If filesToImport.Count = 0 Then
 			Call writeTraceActivity( _
 				Abstract.LogManager.ILogTrace.TraceLevels.info, _
-				String.Format("No file Journal Entry ({0}) is present into work directory.", config.maskFileCoGe))
+				String.Format(MSG_IMPORT_PNOTA_NO_FILES_MSG, config.maskFileCoGe))
 
 			Return
 		End If
 
 		Call writeTraceActivity( _
 			Abstract.LogManager.ILogTrace.TraceLevels.info, _
-			String.Format("'{0}' Journal Entry files are present in '{1}'", filesToImport.Count, pathImport))
+			String.Format(MSG_IMPORT_PNOTA_FOUND_FILES_MSG, filesToImport.Count, pathImport))
 
 		For Each fileToImport As String In filesToImport
 			' Set before run so that, if run throws, the outer handler knows which file to move
@@ -194,7 +194,7 @@ Module ModuleB1
 
 			Call writeTrace( _
 				Abstract.LogManager.ILogTrace.TraceLevels.info, _
-				String.Format("Importing file '{0}'.", pathImport & fileToImport))
+				String.Format(MSG_IMPORT_APPLICATION_CURRENT_FILE_MSG, pathImport & fileToImport))
 
 			' A False result leaves the file in the work folder, neither archived nor moved aside,
 			' and the loop goes on with the next file.
@@ -203,7 +203,7 @@ Module ModuleB1
 
 				Call writeTraceActivity( _
 					Abstract.LogManager.ILogTrace.TraceLevels.info, _
-					String.Format("File archived in '{0}'.", fileArchived))
+					String.Format(MSG_IMPORT_ARCHIVED_FILE_MSG, fileArchived))
 			End If
 		Next
 	End Sub

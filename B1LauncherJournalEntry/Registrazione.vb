@@ -26,7 +26,7 @@ Public Class Registrazione
 
 		Catch ex As Exception
 			Throw New CommonLib.B1UpdateItemException( _
-			 String.Format("[Row {0}] A double CoGe account '{1}' is indicated for registration '{2}'.", itm.row, itm.contoCoGe, numRegistrazione))
+			 String.Format(ERR_IMPORT_COGE_CODE_DOUBLE_KEY_MSG, itm.row, itm.contoCoGe, numRegistrazione))
 
 		End Try
 	End Sub
@@ -111,7 +111,7 @@ End Class
 Public Class ImportJournalEntryReadingFileException : Inherits ApplicationException
 	Sub New(ByVal filename As String, ByVal message As String)
 		MyBase.New( _
-		 String.Format("The reading for the file '{0}' to import the Journal Entry is failed for following reason: '{1}'", _
+		 String.Format(ERR_IMPORT_PNOTA_FILE_READING_MSG, _
 			filename,
 			message))
 	End Sub
@@ -120,7 +120,7 @@ End Class
 Public Class JournalEntryRegistrationUnbalanceException : Inherits ApplicationException
 	Sub New(ByVal row As Integer, ByVal numReg As String, ByVal diff As Single)
 		MyBase.New( _
-		 String.Format("[Row {0}] Registration '{1}' does not balance for '{2}'.", _
+		 String.Format(ERR_JE_REGISTRATION_UNBALANCE_ERR_MSG, _
 			row, _
 			numReg, _
 			diff))
