@@ -7,7 +7,7 @@ Public Class ConfigFileOpeningException
     Inherits System.ApplicationException
 
     Sub New(ByVal configFileName As String, ByVal msg As String)
-        MyBase.New(String.Format("Errore nell'apertura del file di configurazione {0}." & vbCrLf & "{1}", configFileName, msg))
+        MyBase.New(String.Format(ERR_CONFIG_FILE_OPENING, configFileName, msg))
     End Sub
 
 End Class

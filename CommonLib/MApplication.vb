@@ -40,8 +40,7 @@ Module MApplication
    "{1}"
 
     ''' <summary>
-    ''' This template has no numeric code and repeats the text that ConfigFileOpeningException
-    ''' builds.
+    ''' This template has no numeric code; ConfigFileOpeningException builds its text from it.
     ''' </summary>
     Public Const ERR_CONFIG_FILE_OPENING As String = _
    "Errore nell'apertura del file di configurazione {0}." & vbCrLf & _
