@@ -180,11 +180,11 @@ Friend Class CShared
                 ElseIf IsNumeric(predName) Then
 
                     ' Numero troppo alto: fuori controllo
-                    If CDbl(predName) <= 32767 Then
+                    If CDbl(predName) <= Short.MaxValue Then
                         predsRoot(n2) = predName
                         n2 = n2 + 1
                     Else
-                        Throw New ArgumentOutOfRangeException("Index name", 32768.ToString, "Il numero dei nodi ammessi ha superato il limite consentito.")
+                        Throw New ArgumentOutOfRangeException("Index name", (Short.MaxValue + 1).ToString, "Il numero dei nodi ammessi ha superato il limite consentito.")
                     End If
                 End If
             End If

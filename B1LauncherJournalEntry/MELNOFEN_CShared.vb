@@ -293,7 +293,6 @@ Public Class MELNOFEN_CShared
 	Optional ByVal counterSep As String = "", _
 	Optional ByVal stopHole As Boolean = True) As String
 
-		Dim itm As String
 		Dim extentionSep As String
 
 		If extention Is Nothing Then extention = ""
@@ -337,32 +336,29 @@ Public Class MELNOFEN_CShared
 
 		Dim y As Integer
 		Dim i As Integer
-		Dim x As Boolean
-		Dim count As Boolean
-		Dim j() As String
+		Dim found As Boolean
+		Dim suffixes() As String
 		Dim counterArray As Integer
 		Dim itm_substring As String
-		Dim itm_substring2 As String
 
 		y = brothersCounter
-		x = False
-		count = False
+		found = False
 		For i = 0 To y - 1
 			If Not _isExtension Then
 				If brothers(i).ToLower = nameLower Then
-					count = True
+					found = True
 					Exit For
 				End If
 			Else
 				If brothers(i).ToLower = (nameLower & extentionSep.ToLower) Then
-					count = True
+					found = True
 					Exit For
 				End If
 			End If
 
 		Next
 
-		If Not (count) And (stopHole) Then
+		If Not (found) And (stopHole) Then
 			getNextUniqueName = rootName
 			If _isExtension Then
 				getNextUniqueName = getNextUniqueName & extentionSep
@@ -371,12 +367,11 @@ Public Class MELNOFEN_CShared
 			Return (getNextUniqueName)
 		End If
 
-		x = False
-		count = False
+		found = False
 
 		' One slot more than the brother count; unused slots stay Nothing and are skipped as
 		' non-numeric.
-		ReDim j(brothersCounter)
+		ReDim suffixes(brothersCounter)
 		counter = 0
 		For i = 0 To brothers.GetUpperBound(0)
 			If nameLower = Left(brothers(i), rootLength).ToLower Then
@@ -391,16 +386,16 @@ Public Class MELNOFEN_CShared
 				End If
 
 				If itm_substring.Length = 0 Then
-					j(counter) = itm_substring
+					suffixes(counter) = itm_substring
 					counter = counter + 1
 				ElseIf IsNumeric(itm_substring) Then
 					' Counters are limited to 32767; a larger number among the brothers throws
 					' instead of being skipped.
-					If CDbl(itm_substring) <= 32767 Then
-						j(counter) = itm_substring
+					If CDbl(itm_substring) <= Short.MaxValue Then
+						suffixes(counter) = itm_substring
 						counter = counter + 1
 					Else
-						Throw New ArgumentOutOfRangeException("Index name", 32768.ToString, "Il numero dei nodi ammessi ha superato il limite consentito.")
+						Throw New ArgumentOutOfRangeException("Index name", (Short.MaxValue + 1).ToString, "Il numero dei nodi ammessi ha superato il limite consentito.")
 					End If
 				End If
 			End If
@@ -408,13 +403,13 @@ Public Class MELNOFEN_CShared
 		' If the only match is the bare name, numbering starts at 1. If it is a numbered name,
 		' stopHole is False here and the next number follows it.
 		If counter = 1 Then
-			If j(0).Equals("") Then
+			If suffixes(0).Equals("") Then
 				getNextUniqueName = rootName & counterSep & "1"
 				If _isExtension Then
 					getNextUniqueName = getNextUniqueName & extentionSep
 				End If
 			Else
-				getNextUniqueName = rootName & counterSep & (CInt(j(0)) + 1) & extentionSep
+				getNextUniqueName = rootName & counterSep & (CInt(suffixes(0)) + 1) & extentionSep
 			End If
 
 			Return getNextUniqueName
@@ -423,34 +418,34 @@ Public Class MELNOFEN_CShared
 		counterArray = 0
 
 		If stopHole Then
-			Dim obj As Boolean
-			Dim _iterationRisk As Integer
+			Dim isFree As Boolean
+			Dim candidate As Integer
 
-			_iterationRisk = 1
-			obj = True
+			candidate = 1
+			isFree = True
 			' Starting at 1, count up while the value is in use; the first unused value is the
 			' hole to fill.
-			While obj
+			While isFree
 				y = counter - 1
 				For i = 0 To y
-					If j(i).Length > 0 Then
-						If _iterationRisk = CInt(j(i)) Then
-							obj = False
+					If suffixes(i).Length > 0 Then
+						If candidate = CInt(suffixes(i)) Then
+							isFree = False
 							Exit For
 						End If
 					End If
 				Next
-				If obj Then
+				If isFree Then
 					Exit While
 				Else
-					_iterationRisk = _iterationRisk + 1
-					obj = True
+					candidate = candidate + 1
+					isFree = True
 				End If
 
 			End While
-			counterArray = _iterationRisk
+			counterArray = candidate
 		Else
-			For Each tmpVal As String In j
+			For Each tmpVal As String In suffixes
 				If IsNumeric(tmpVal) Then
 					If Integer.Parse(tmpVal) > counterArray Then
 						counterArray = Integer.Parse(tmpVal)

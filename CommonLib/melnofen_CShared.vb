@@ -271,7 +271,7 @@ Public Class MELNOFEN_CShared
             End If
 
             'now search for the higher index
-            Dim xCndx(size) As String
+            Dim suffixes(size) As String
             Dim j As Integer
             j = 0
             For i = 0 To brothers.GetUpperBound(0)
@@ -288,7 +288,7 @@ Public Class MELNOFEN_CShared
                         bro = ""
                     End If
                     If bro.Length = 0 Then
-                        xCndx(j) = bro
+                        suffixes(j) = bro
                         j = j + 1
                         trovato = True
                     Else
@@ -298,7 +298,7 @@ Public Class MELNOFEN_CShared
                             ' Counters above Short.MaxValue (32767) abort the search with an
                             ' exception.
                             If CDbl(bro) <= Short.MaxValue Then
-                                xCndx(j) = bro
+                                suffixes(j) = bro
                                 j = j + 1
                             Else
                                 Throw New ArgumentOutOfRangeException("Index name", (Short.MaxValue + 1).ToString, "Il numero dei nodi ammessi ha superato il limite consentito.")
@@ -310,11 +310,11 @@ Public Class MELNOFEN_CShared
             ' A single match means either only the bare root exists, so counter 1 follows, or only
             ' one numbered name exists, when stopHole is False, so its counter + 1 follows.
             If j = 1 Then
-                If xCndx(0).Equals("") Then
+                If suffixes(0).Equals("") Then
                     newname = rootName & counterSep & "1"
                     If plusExtention Then newname = newname & ext
                 Else
-                    newname = rootName & counterSep & (CInt(xCndx(0)) + 1)
+                    newname = rootName & counterSep & (CInt(suffixes(0)) + 1)
                     If plusExtention Then newname = newname & ext
                 End If
             Else
@@ -324,8 +324,8 @@ Public Class MELNOFEN_CShared
                     Dim notFound As Boolean = True
                     While True
                         For i = 0 To j - 1
-                            If xCndx(i).Length > 0 Then
-                                If counter = CInt(xCndx(i)) Then
+                            If suffixes(i).Length > 0 Then
+                                If counter = CInt(suffixes(i)) Then
                                     notFound = False
                                     Exit For
                                 End If
@@ -336,7 +336,7 @@ Public Class MELNOFEN_CShared
                         notFound = True
                     End While
                 Else
-                    For Each c As String In xCndx
+                    For Each c As String In suffixes
                         If IsNumeric(c) Then
                             If (Integer.Parse(c) > counter) Then
                                 counter = Integer.Parse(c)
