@@ -128,10 +128,10 @@ Public Class MELNOFEN_CShared
 				IO.FileMode.Open, _
 				IO.FileAccess.Read)
 
-			Dim sw As IO.BinaryReader = New IO.BinaryReader(fsRead)
+			Dim reader As IO.BinaryReader = New IO.BinaryReader(fsRead)
 
-			_binaryArray = sw.ReadBytes(fsRead.Length)
-			sw.Close()
+			_binaryArray = reader.ReadBytes(fsRead.Length)
+			reader.Close()
 			fsRead.Close()
 			End Using
 

@@ -29,10 +29,10 @@ Module MELNOFEN_MShared
 				System.IO.FileMode.Open, _
 				System.IO.FileAccess.Read)
 
-			Dim sw As System.IO.BinaryReader = New System.IO.BinaryReader(fsRead)
+			Dim reader As System.IO.BinaryReader = New System.IO.BinaryReader(fsRead)
 
-			_binaryArray = sw.ReadBytes(fsRead.Length)
-			sw.Close()
+			_binaryArray = reader.ReadBytes(fsRead.Length)
+			reader.Close()
 			fsRead.Close()
 			End Using
 
