@@ -214,7 +214,7 @@ IO.Path.DirectorySeparatorChar
     Public Function Str2AsciiFileNewLine(ByVal filename As String, ByRef record As String, ByVal mode As IO.FileMode) As Boolean
 
         ' Concatenation passes a temporary, so the caller's record is not modified.
-        Return Str2AsciiFile(filename, record & Chr(13) & Chr(10), mode)
+        Return Str2AsciiFile(filename, record & vbCrLf, mode)
 
     End Function
 
@@ -290,7 +290,7 @@ IO.Path.DirectorySeparatorChar
         If sText Is Nothing Then
             Return ""
         Else
-            Return sText.Replace("'", Chr(1))
+            Return sText.Replace("'", Chr(CHANGE_PER_APICE))
         End If
     End Function
 
