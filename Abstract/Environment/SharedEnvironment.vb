@@ -21,16 +21,16 @@ Public Class SharedEnvironment
             Throw New ConfigFileMissingException
         End If
         Dim vol As String = ""
-        Dim psw As String
+        Dim dirPath As String
         Dim fname As String
         Dim ext As String
 
         vol = ""
-        psw = ""
+        dirPath = ""
         fname = ""
         ext = ""
         CShared.splitFileName(configFullname, vol, _
-                psw, fname, ext)
+                dirPath, fname, ext)
         ' A one-letter volume gets a colon, e.g. "C" becomes "C:".
         If vol.Length = 1 Then
             vol = vol & ":"
@@ -38,7 +38,7 @@ Public Class SharedEnvironment
         ' Always contains a dot, so the property below never sees a single-part name from this
         ' constructor.
         _configFileName = fname & "." & ext
-        _configPath = vol & psw
+        _configPath = vol & dirPath
     End Sub
 
     Public ReadOnly Property username() As String _
