@@ -542,7 +542,7 @@ Public Class LauncherPrimaNota
 				Try
 					'Alla chiave viene aggiunto il protocollo di fine mese (anno e mese)
 					Dim keyDoc As String = fields(ID2_TPCNT) & fields(ID2_ANREG) & fields(ID2_MSREG).PadLeft(2, "0"c)
-					Select regsRow.tipoConto
+					Select Case regsRow.tipoConto
 						Case Documento.TipiConto.Account
 							If regsAccounts.entries.ContainsKey(keyDoc) Then
 								regsDoc = regsAccounts.entries(keyDoc)

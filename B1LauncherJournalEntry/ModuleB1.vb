@@ -147,10 +147,10 @@ Module ModuleB1
 				Abstract.LogManager.ILogTrace.TraceLevels.critical, _
 				ex.Message)
 
-			Dim fileXXX As String = ""
-			Call MELNOFEN_CShared.splitFileName(_fileInProcess, filename:=fileXXX)
+			Dim fileNameInProcess As String = ""
+			Call MELNOFEN_CShared.splitFileName(_fileInProcess, filename:=fileNameInProcess)
 
-			If fileXXX.Equals("") Then
+			If fileNameInProcess.Equals("") Then
 				Return
 			End If
 
@@ -216,15 +216,15 @@ Module ModuleB1
 		Dim filesToImport As ArrayList = New ArrayList
 
 		For Each fp In filesFullPath
-			Dim dmy As String = ""
+			Dim baseName As String = ""
 			Dim ext As String = ""
 			Dim filename As String
 			Dim drv As String = ""
-			Dim efd As String = ""
-			Call MELNOFEN_CShared.splitFileName(fp, drive:=drv, path:=efd, filename:=dmy, extention:=ext)
+			Dim folder As String = ""
+			Call MELNOFEN_CShared.splitFileName(fp, drive:=drv, path:=folder, filename:=baseName, extention:=ext)
 			' Only the name and extension are kept, so "C:\in\je01.csv" becomes "je01.csv". The
 			' caller prefixes the work folder again.
-			filename = dmy & "." & ext
+			filename = baseName & "." & ext
 
 			filesToImport.Add(filename)
 		Next
